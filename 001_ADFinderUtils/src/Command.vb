@@ -1,0 +1,6 @@
+Imports ADODB
+''' <summary>
+''' Declares no members and uses nothing from ADODB.
+''' </summary>
+Public Class Command
+End Class
