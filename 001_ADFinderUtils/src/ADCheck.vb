@@ -286,6 +286,12 @@ Public Class ADException
 
     Private _ErrorNumber As Integer
 
+    Public Enum ADErrorCode As Integer
+        ErrorOpeningConnection = Constants.ERROR_CANT_OPEN_OLEDB_CONNECTION
+        ADFinderConfigurationError = Constants.ERROR_EMPTY_VALUE
+        NotSupported = Constants.ERROR_NOT_SUPPORTD
+    End Enum
+
     Public Sub New(ByVal Message As String, ByVal ErrNum As Integer)
         MyBase.New(Message, Nothing)
         _ErrorNumber = ErrNum

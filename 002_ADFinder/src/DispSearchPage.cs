@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 
 using System.Drawing;
-using ADFinder.DBS.LocalDbConfig;
+using static ADFinder.DBS.LocalDbConfig;
 
 namespace ADFinder
 {

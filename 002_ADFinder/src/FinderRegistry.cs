@@ -15,6 +15,11 @@ namespace ADFinder
         private static Hashtable hTable;
         private static string[] Keys = null;
 
+        // The SI_SEARCH_METHOD_* values: names default to starts-with, the other fields to contains.
+        public const int SiSearchMethod_LookFor_StartsWith = 1;
+        public const int SiSearchMethod_LookFor_Contains = 2;
+        public const int SiSearchMethod_LookFor_Exact = 3;
+
         #region Registry Settings
 
         #region Registry Configuraion Property

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 using System.Drawing;
-using ADFinder.DBS.LocalDbConfig;
+using static ADFinder.DBS.LocalDbConfig;
 
 namespace ADFinder
 {
@@ -112,7 +112,7 @@ namespace ADFinder
         {
             dgv1General.Rows.Clear();
 
-            TblColumnsConfig.TblColInfoItem[] colInfoList = TblColumnsConfig.GetList();
+            TblColumnsConfig.TblColInfoItem[] colInfoList = Inst.tblColumnsConfig.GetList();
             foreach (TblColumnsConfig.TblColInfoItem item in colInfoList)
             {
                 // The flags come from bool.ToString, so a cell shows True or False until Yes or No

@@ -213,6 +213,12 @@ namespace ADFinder
 				}
 			}
 
+			// With no searchable column nothing can match; the filter must still be valid.
+			if(szRowFilter == string.Empty)
+			{
+				szRowFilter = "0 = 1";
+			}
+
 			if(AppReg.Instance.SiSearchResultIncludePhone == 1)
 			{
 				// Keeps only rows that have a phone not marked DELETE, or a mobile number.

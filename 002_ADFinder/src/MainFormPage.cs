@@ -3,7 +3,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using Common;
+using ADFinder.Common;
 
 namespace ADFinder
 {
@@ -522,17 +522,17 @@ namespace ADFinder
 				this.ColInfo("EmployeeID").bSearchable = chkBox_searchEmployeeID.Checked;
 
 				// Stored as 1 or 0. Loading treats any nonzero value as checked.
-				AppReg.SiSearchResultIncludePhone = chkBox_OnlyPhoneRow.Checked ? 1 : 0;
+				AppReg.Instance.SiSearchResultIncludePhone = chkBox_OnlyPhoneRow.Checked ? 1 : 0;
 
 				// Only Normal or Large is ever saved from here. Any other stored width is
 				// replaced.
 				if (this.rButNormal.Checked)
-					AppReg.UiForm_Width = (int) Common.FormSize.Normal;
+					FinderRegistry.FormWidth = (int) Common.FormSize.Normal;
 				else
-					AppReg.UiForm_Width = (int) Common.FormSize.Large;
+					FinderRegistry.FormWidth = (int) Common.FormSize.Large;
 
 				// The seconds are stored back as milliseconds, so 20 becomes 20000.
-				AppReg.HideFormFadingTimeout = (int) this.numericUpDown1.Value * 1000;
+				AppReg.Instance.HideFormFadingTimeout = (int) this.numericUpDown1.Value * 1000;
 
 				// DialogResult is set before Close so the caller sees OK.
 				this.DialogResult = DialogResult.OK;
@@ -559,7 +559,7 @@ namespace ADFinder
 		/// </summary>
 		private ADFinder.DBS.LocalDbConfig.TblColumnsConfig.TblColInfoItem ColInfo(string dbsColName)
 		{
-			return ADFinder.DBS.LocalDbConfig.TblColumnsConfig.ColItem(dbsColName);
+			return ADFinder.DBS.LocalDbConfig.Inst.tblColumnsConfig.ColItem(dbsColName);
 		}
 
 		private void SetGui(CheckBox cbShow, CheckBox cbSearch, string szCbName)
@@ -609,7 +609,7 @@ namespace ADFinder
 			SetGui(chkBox_showCoreID,      chkBox_searchCoreID,     "CoreID");
 			SetGui(chkBox_showEmployeeID,  chkBox_searchEmployeeID, "EmployeeID");
 
-			this.chkBox_OnlyPhoneRow.Checked = (AppReg.SiSearchResultIncludePhone != 0);
+			this.chkBox_OnlyPhoneRow.Checked = (AppReg.Instance.SiSearchResultIncludePhone != 0);
 
 			// This enforces the rule that a field cannot be searchable unless it is shown, even
 			// when loading raised no CheckedChanged event.
@@ -617,7 +617,7 @@ namespace ADFinder
 			
 
 			// Any stored width other than Large, including a custom one, is shown as Normal.
-			if (AppReg.UiForm_Width == Convert.ToUInt32(Common.FormSize.Large))
+			if (FinderRegistry.FormWidth == Convert.ToUInt32(Common.FormSize.Large))
 			{
 				this.rbutLarge.Checked = true;
 				this.rButNormal.Checked = false;
@@ -630,7 +630,7 @@ namespace ADFinder
 
 			// The stored value is in milliseconds. Integer division truncates, so 7900 becomes 7
 			// seconds.
-			int nTimeSec = AppReg.HideFormFadingTimeout / 1000;
+			int nTimeSec = AppReg.Instance.HideFormFadingTimeout / 1000;
 			// The value is clamped to the control's 5..30 range first, because assigning Value
 			// outside Minimum..Maximum throws. For example, 45000 ms gives 30 and 2500 ms gives 5.
 			nTimeSec = Math.Min(nTimeSec, Decimal.ToInt32(this.numericUpDown1.Maximum));

@@ -31,7 +31,7 @@ namespace ADFinder
 		{
                        this.BackColor = System.Drawing.Color.Linen;
 			// Let the frame size be a constant %%
-			if( AppReg.UiForm_Width == System.Convert.ToUInt32( Common.FormSize.Large) )
+			if( FinderRegistry.FormWidth == System.Convert.ToUInt32( Common.FormSize.Large) )
 			{
 				rbutLarge.Checked = true;
 				rButNormal.Checked = false;
@@ -43,20 +43,20 @@ namespace ADFinder
 			}
 
 			// #2: Fading out duration
-			int nTemp = AppReg.HideFormFadingTimeout / 1000;
+			int nTemp = AppReg.Instance.HideFormFadingTimeout / 1000;
 			nTemp = System.Math.Min( nTemp, (int)NumUpDn_FadingOutDuration.Maximum );
 			nTemp = System.Math.Max( nTemp, (int)NumUpDn_FadingOutDuration.Minimum );
 			NumUpDn_FadingOutDuration.Value = nTemp;
 
 			// #3: Max. Number of Rows to be Retrieved from DB
-			nTemp = AppReg.DbsSelectTOPNumber;
+			nTemp = FinderRegistry.DbsSelectTOPNumber;
 			// Clamped to the control's 10..1000000 range before assignment.
 			nTemp = System.Math.Min( nTemp, (int)NumUpDn_MaxResultToDisp.Maximum ); 
 			nTemp = System.Math.Max( nTemp, (int)NumUpDn_MaxResultToDisp.Minimum ); 
 			NumUpDn_MaxResultToDisp.Value = nTemp;
 
             // #4: Sync time interval
-            nTemp = AppReg.Sync_Interval / 1000;
+            nTemp = AppReg.Instance.Sync_Interval / 1000;
             // Clamped to the control's 30..100000000 second range before assignment.
             nTemp = System.Math.Min(nTemp, (int)NumUpDn_ADSyncInterval.Maximum);
             nTemp = System.Math.Max(nTemp, (int)NumUpDn_ADSyncInterval.Minimum);
@@ -67,18 +67,18 @@ namespace ADFinder
 		{
 			// #1: Window size 
 			if( rButNormal.Checked )
-				AppReg.UiForm_Width = 450;
+				FinderRegistry.FormWidth = 450;
 			else 
-				AppReg.UiForm_Width = 700;
+				FinderRegistry.FormWidth = 700;
 
 			// #2: Fading out duration
-			AppReg.HideFormFadingTimeout = (int)NumUpDn_FadingOutDuration.Value * 1000;
+			AppReg.Instance.HideFormFadingTimeout = (int)NumUpDn_FadingOutDuration.Value * 1000;
 
 			// #3: Max. Number of Rows to be Retrieved from DB
-			AppReg.DbsSelectTOPNumber = (int) NumUpDn_MaxResultToDisp.Value;
+			FinderRegistry.DbsSelectTOPNumber = (int) NumUpDn_MaxResultToDisp.Value;
 
             // #4: Sync interval
-            AppReg.Sync_Interval = (int)NumUpDn_ADSyncInterval.Value * 1000;
+            AppReg.Instance.Sync_Interval = (int)NumUpDn_ADSyncInterval.Value * 1000;
 
 			return true;
 		}

@@ -560,15 +560,16 @@ namespace ADFinder
         }
 
         /// <summary>
-        /// Written to the registry as a string, and the table gets the string too; readers convert
-        /// with Convert.ToInt32. If the write throws, nothing changes and nothing is reported.
+        /// Written to the registry as a string; the table keeps the number, as a load from the
+        /// registry would, so the flag readers (Convert.ToBoolean) can read it back. If the write
+        /// throws, nothing changes and nothing is reported.
         /// </summary>
         protected void SetKeyValue(string Key, int Value)
         {
             try
             {
                 this.m_regKey.SetValue(Key, Value.ToString());
-                this.hTableInt[Key] = Value.ToString();
+                this.hTableInt[Key] = Value;
             }
             catch (Exception)
             {

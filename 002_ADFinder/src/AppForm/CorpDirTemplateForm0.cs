@@ -7,8 +7,6 @@ using System.ComponentModel;
 
 using ADFinder.Utils;
 using ADFinder.Utils.Imaging;
-using ADFinder.Utils.Logger;
-using ADFinder.Localization;
 using ADFinder.Properties;
 
 namespace ADFinder.AppForm

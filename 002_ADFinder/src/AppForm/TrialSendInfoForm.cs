@@ -11,7 +11,6 @@ using EnhancedGlassButton;
 
 // From this Project
 using ADFinder.AppForm;
-using ADFinder.Config;
 using ADFinder.CustomControls;
 
 

@@ -20,7 +20,7 @@ namespace ADFinder.AppRegistry
 
         public void SetDefaultValues(StreamReader sr)
         {
-            Reg_Base.AddHashTable(sr, hTableStr, "AD_DOMAIN1", "Default"); 
+            AddHashTable(sr, hTableStr, "AD_DOMAIN1", "Default"); 
         }
 
         public void WriteDefaultValuesToRegistry()

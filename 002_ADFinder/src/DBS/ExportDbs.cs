@@ -1,7 +1,6 @@
 using System;
 
 using System.IO;
-using Excel = Microsoft.Office.Interop.Excel;
 
 
 using System.Data;

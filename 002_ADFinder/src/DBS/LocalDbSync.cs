@@ -226,8 +226,8 @@ namespace ADFinder.DBS
 
                     RegExpression.eRegExpCommand cmd = RegExpression.eRegExpCommand.CMD_NONE;
                     bool bReplaceVars = AppRegExpression.ApplyCustomerRulesOnRow(ref hashVars, ref cmd);
-                    // CMD_NO_APPEND drops the row even when the rules also replaced values.
-                    if (cmd == RegExpression.eRegExpCommand.CMD_NO_APPEND)
+                    // CMD_REJECT_RECORD drops the row even when the rules also replaced values.
+                    if (cmd == RegExpression.eRegExpCommand.CMD_REJECT_RECORD)
                     {
                         bRetVal = false;
                     }

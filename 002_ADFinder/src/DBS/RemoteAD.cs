@@ -4,7 +4,6 @@ using System.Drawing;
 using ADODB;
 using ADFinder;
 using ADFinder.DBS;
-using ADFinder.Utils.Logger;
 
 using System.IO;
 
@@ -12,7 +11,6 @@ using System.Windows.Forms;
 using System.DirectoryServices;
 using ADFinder.Features;
 using ADFinder.Properties;
-using ADFinder.Utils.DateTimeServices;
 
 namespace ADFinder.DBS
 {

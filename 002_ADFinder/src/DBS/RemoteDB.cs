@@ -34,8 +34,8 @@ namespace ADFinder.DBS
         public RemoteDb()
         {
             RemoteDbConfig.TblColumnsConfig.TblColInfoItem[] pTblColInfo;
-            pTblColInfo = RemoteDbConfig.TblColumnsConfig.GetList();
-            int nTotalColumns = RemoteDbConfig.TblColumnsConfig.GetListSize();
+            pTblColInfo = RemoteDbConfig.Inst.tblColumnsConfig.GetList();
+            int nTotalColumns = RemoteDbConfig.Inst.tblColumnsConfig.GetListSize();
             // Get the User Table columns names
             m_oUsersTableColumnsNames = new object[nTotalColumns];
             for (int i = 0; i < nTotalColumns; i++)
@@ -255,7 +255,7 @@ namespace ADFinder.DBS
             bool bPhoneBookSettingsFound = false;
 
             string szRow = String.Empty;
-            int loggerTraceLevel = AppReg.LoggerTraceLevel;
+            int loggerTraceLevel = AppReg.Instance.LoggerTraceLevel;
 
             for (int colIdx = 0; colIdx < nMaxCol; colIdx++)	// In-record columns indicator
             {
@@ -340,7 +340,7 @@ namespace ADFinder.DBS
                         // userAccountControl having the 0x0002 bit set reflects a "disabled" account
                         // so we should not accept this row at all
                         // imp: do not produce depyg message there since generates alot of messagess
-                        if (AppReg.DbsAD_AvoidInactiveAccountRecord != 1)    // Used to turn on/off
+                        if (AppReg.Instance.DbsAD_AvoidInactiveAccountRecord != 1)    // Used to turn on/off
                             break;
                         else if (szVal.Length <= 0)
                             break;
@@ -390,7 +390,7 @@ namespace ADFinder.DBS
             }
 
             // If required, validate the record based upon some phone numbers
-            if (AppReg.DbsAD_AvoidNoPhoneRecord == 1)
+            if (AppReg.Instance.DbsAD_AvoidNoPhoneRecord == 1)
             {
                 // If telephoneNumber or mobile is not in the column list, its index stays -1 and
                 // it never counts. With neither configured and this setting on, every record is
@@ -408,7 +408,7 @@ namespace ADFinder.DBS
             }
 
             // If required, Ignore the full name empty row
-            if (AppReg.DbsAD_AvoidNoNamesRecord == 1 && bFullNameIsEmpty)
+            if (AppReg.Instance.DbsAD_AvoidNoNamesRecord == 1 && bFullNameIsEmpty)
                     bAccept = false;
 
             // Print log messages
@@ -436,7 +436,7 @@ namespace ADFinder.DBS
                     // userAccountControl having the 0x0002 bit set reflects a "disabled" account
                     // so we should not accept this row at all
                     // imp: do not produce depyg message there since generates alot of messagess
-                    if (AppReg.DbsAD_AvoidInactiveAccountRecord != 1)    // Used to turn on/off
+                    if (AppReg.Instance.DbsAD_AvoidInactiveAccountRecord != 1)    // Used to turn on/off
                         break;
                     else if (szFieldVal.Length <= 0)
                         break;
@@ -451,7 +451,7 @@ namespace ADFinder.DBS
 
                 case "telephoneNumber":
                     // If required, Ignore the no phone records
-                    if ((AppReg.DbsAD_AvoidNoPhoneRecord == 1) && (szFieldVal.Length == 0))
+                    if ((AppReg.Instance.DbsAD_AvoidNoPhoneRecord == 1) && (szFieldVal.Length == 0))
                     {
                         bAccept = false;
                     }

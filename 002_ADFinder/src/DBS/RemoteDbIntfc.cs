@@ -4,8 +4,6 @@ using ADODB;
 using ADFinder.DBS;
 using System.Windows.Forms;
 using ADFinder.Features;
-using ADFinder.Utils.Logger;
-using Excel;
 namespace ADFinder.DBS
 {
     /// <summary>

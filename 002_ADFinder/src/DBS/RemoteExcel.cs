@@ -6,7 +6,7 @@ using System.IO;
 using System.Xml;
 using System.Windows.Forms;
 
-using Excel;
+using ExcelDataReader;
 
 namespace ADFinder.DBS
 {
@@ -229,12 +229,11 @@ namespace ADFinder.DBS
                 }
                 // The header row must become the column names, or the mapping in GetRows finds
                 // none of its external names.
-                excelReader.IsFirstRowAsColumnNames = true;
+                DataTable result = ExcelSheetReader.ReadFirstRowAsHeader(excelReader);
 
-                DataSet result = excelReader.AsDataSet(false);
                 // This replaces the caller's table through the ref chain, so _externalDataTable
                 // becomes the reader's table. Only the first sheet is used.
-                dt = result.Tables[0];
+                dt = result;
                 excelReader.Close();
                 stream.Close();
             }

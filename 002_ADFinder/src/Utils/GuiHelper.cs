@@ -235,8 +235,9 @@ namespace ADFinder.Utils
         public static void SetAppProcessDPIAware()
         {
             OperatingSystem os = Environment.OSVersion;
-            // This skips the call on NT 5.x systems, which predate SetProcessDPIAware.
-            if (!os.VersionString.Contains("Microsoft Windows NT 5"))
+            // This skips the call on NT 5.x systems, which predate SetProcessDPIAware, and off
+            // Windows, where there is no user32.
+            if (os.Platform == PlatformID.Win32NT && !os.VersionString.Contains("Microsoft Windows NT 5"))
             {
                 SetProcessDPIAware();
             }
