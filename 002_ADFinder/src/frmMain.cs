@@ -9,6 +9,7 @@ using ADFinder.CustomControls;
 using ADFinder.DBS;
 using ADFinder.Features;
 using ADFinder.AppForm;
+using ADFinder.SETTING_V1;
 using ADFinder.Utils;
 using EnhancedControls;
 
@@ -74,6 +75,8 @@ namespace ADFinder
 			m_menu = new ContextMenuStrip(components);
 			m_menu.Items.Add("Sync now", null, delegate { SyncManager.CreateInstance().RequestSyncProcess(); });
 			m_menu.Items.Add("Export", null, delegate { ExportSearchResult(); });
+			if (AppReg.Instance.IsAdmin != 0)
+				m_menu.Items.Add("Settings", null, delegate { OpenSettings(); });
 			m_menu.Items.Add(new ToolStripSeparator());
 			m_menu.Items.Add("Exit", null, delegate { Shutdown(false, false); });
 
@@ -358,6 +361,25 @@ namespace ADFinder
 			}
 		}
 
+		/// <summary>
+		/// The settings dialog changes the column items in place on OK; they are kept in AppReg
+		/// and the grid and the search follow them at once.
+		/// </summary>
+		private void OpenSettings()
+		{
+			SettingMainPageForm dlg = new SettingMainPageForm();
+			dlg.FormClosed += delegate
+			{
+				if (dlg.DialogResult == DialogResult.OK)
+				{
+					LocalDbConfig.Inst.tblColumnsConfig.Save();
+					BuildGridColumns();
+					Search(txtSearch.Text);
+				}
+			};
+			dlg.Show(this);
+		}
+
 		#endregion
 
 		#region Show, hide and fade
@@ -415,6 +437,10 @@ namespace ADFinder
 		private void timerHide_Tick(object sender, EventArgs e)
 		{
 			timerHide.Stop();
+			// A dialog of the window (settings) keeps it on screen.
+			foreach (Form owned in OwnedForms)
+				if (owned.Visible)
+					return;
 			timerFade.Start();
 		}
 

@@ -56,6 +56,18 @@ namespace ADFinder.SETTING_V1
             // Header height is fixed while the designer layout is applied. Load switches it to
             // AutoSize once the header style has been set.
             myGridTable1.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing;        
+
+            // A ticked box is committed at once, so that the show/search rule runs on each change.
+            myGridTable1.CurrentCellDirtyStateChanged += delegate { myGridTable1.CommitEdit(DataGridViewDataErrorContexts.Commit); };
+            myGridTable1.CellValueChanged += delegate(object sender, DataGridViewCellEventArgs e)
+            {
+                // Only a column made hidden or made searchable needs the rule; the rule's own
+                // clearing of Searchable does not run it again.
+                string szColumn = myGridTable1.Columns[e.ColumnIndex].Name;
+                bool bChecked = true.Equals(myGridTable1[e.ColumnIndex, e.RowIndex].Value);
+                if ((szColumn == "Displayable" && !bChecked) || (szColumn == "Searchable" && bChecked))
+                    ChkBox_ShowOrSearch_CheckedChanged(sender, e);
+            };
         }
 
         protected override void Dispose(bool disposing)
