@@ -524,7 +524,7 @@ namespace ADFinder.DBS
             {
                 // On any exception, false is returned and value keeps what it held before the
                 // call.
-                value = (Int32)(Microsoft.Win32.Registry.GetValue(szRegPathKeyName, valueName, Microsoft.Win32.RegistryValueKind.DWord));
+                value = (Int32)(Microsoft.Win32.Registry.GetValue(szRegPathKeyName, valueName, null));
             }
             catch
             {
