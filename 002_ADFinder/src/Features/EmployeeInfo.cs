@@ -45,9 +45,8 @@ namespace ADFinder.Features
             }
             set
             {
-                // This setter assigns the property to itself, so calling it recurses until the
-                // stack overflows.
-                EmployeeInfo.siteBrowseMethod = value;
+                // Stored as the number the getter reads back: 0, 1 or 2.
+                AppReg.Instance.EmployeeSiteBrowseMethod = (int)value;
             }
         }
 
