@@ -44,6 +44,8 @@ namespace ADFinder
 		private LocalDbsSearcher m_searcher;
 		private InterProcessNotifications m_interProcessNotifications;
 		private string[] m_gridDbsColNames = new string[0];
+		private List<DataRow> m_gridRows = new List<DataRow>();
+		private int m_cardRowIndex = -1;
 		private string m_formTitleUrl;
 		private int m_syncAnimatorStep;
 		private bool m_bShutdown;
@@ -134,6 +136,9 @@ namespace ADFinder
 			gridResult.RowHeadersVisible = false;
 			gridResult.SelectionMode = DataGridViewSelectionMode.FullRowSelect;
 			gridResult.BackgroundColor = Color.White;
+			gridResult.MouseMove += new MouseEventHandler(gridResult_MouseMove);
+			gridResult.MouseLeave += delegate { HideEmployeeCard(); };
+			gridResult.CellDoubleClick += new DataGridViewCellEventHandler(gridResult_CellDoubleClick);
 
 			lblFound = new Label();
 			lblFound.Dock = DockStyle.Bottom;
@@ -315,9 +320,12 @@ namespace ADFinder
 			try
 			{
 				DataView view = m_searcher.FindUser(searchString);
+				HideEmployeeCard();
 				gridResult.Rows.Clear();
+				m_gridRows.Clear();
 				foreach (DataRowView row in view)
 				{
+					m_gridRows.Add(row.Row);
 					string[] values = new string[m_gridDbsColNames.Length];
 					for (int i = 0; i < values.Length; i++)
 						values[i] = row.Row.Table.Columns.Contains(m_gridDbsColNames[i]) ? row[m_gridDbsColNames[i]].ToString() : string.Empty;
@@ -329,6 +337,7 @@ namespace ADFinder
 			{
 				AppLogger.LogMsgErr1("frmMain.cs: Search: " + ex.ToString());
 				gridResult.Rows.Clear();
+				m_gridRows.Clear();
 				lblFound.Text = "0 found";
 			}
 		}
@@ -356,6 +365,48 @@ namespace ADFinder
 				if (dlg.ShowDialog(this) == DialogResult.OK)
 					new RemoteExcel(null).ExportTableToFile_CVS(table, dlg.FileName);
 			}
+		}
+
+		#endregion
+
+		#region Employee card and site
+
+		/// <summary>All local columns of the found row, shown or not, by local column name.</summary>
+		private Dictionary<string, string> GetGridRowValues(int rowIndex)
+		{
+			Dictionary<string, string> values = new Dictionary<string, string>();
+			DataRow row = m_gridRows[rowIndex];
+			foreach (DataColumn col in row.Table.Columns)
+				values[col.ColumnName] = row[col].ToString();
+			return values;
+		}
+
+		/// <summary>The card follows the row under the pointer; it is hidden off the rows.</summary>
+		private void gridResult_MouseMove(object sender, MouseEventArgs e)
+		{
+			int rowIndex = gridResult.HitTest(e.X, e.Y).RowIndex;
+			if (rowIndex == m_cardRowIndex)
+				return;
+			if (rowIndex < 0 || rowIndex >= m_gridRows.Count)
+			{
+				HideEmployeeCard();
+				return;
+			}
+			m_cardRowIndex = rowIndex;
+			EmployeeInfo.ShowInfo(this, EmployeeInfo.EmpUrl.EmpPhotoUrl, EmployeeInfo.siteBrowseMethod, GetGridRowValues(rowIndex));
+		}
+
+		private void HideEmployeeCard()
+		{
+			m_cardRowIndex = -1;
+			EmployeeInfo.HidePhoto();
+		}
+
+		private void gridResult_CellDoubleClick(object sender, DataGridViewCellEventArgs e)
+		{
+			if (e.RowIndex < 0 || e.RowIndex >= m_gridRows.Count)
+				return;
+			EmployeeInfo.ShowInfo(this, EmployeeInfo.EmpUrl.EmpSiteUrl, EmployeeInfo.siteBrowseMethod, GetGridRowValues(e.RowIndex));
 		}
 
 		#endregion

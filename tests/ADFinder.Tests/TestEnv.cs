@@ -53,6 +53,11 @@ namespace ADFinder.Tests
             type.GetField(field, BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, value);
         }
 
+        public static object GetStatic(Type type, string field)
+        {
+            return type.GetField(field, BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+        }
+
         public static object GetField(object target, string field)
         {
             return target.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);

@@ -345,7 +345,9 @@ namespace ADFinder.Features
 
                 m_photoForm.SetPhotoInfo(fName + " " + lName, phone, mobile);
 
-                m_photoForm.m_pictureBoxUserPhoto.Load(empInfoUrl);
+                // Image.FromFile takes the path as it is, so a backslash is made this system's
+                // separator.
+                m_photoForm.m_pictureBoxUserPhoto.Load(empInfoUrl.Replace('\\', System.IO.Path.DirectorySeparatorChar));
                 FillPictureBoxWithItsImage(m_photoForm.m_pictureBoxUserPhoto);
             }
             catch (Exception )
