@@ -45,9 +45,8 @@ namespace ADFinder.Features
             }
             set
             {
-                // This setter assigns the property to itself, so calling it recurses until the
-                // stack overflows.
-                EmployeeInfo.siteBrowseMethod = value;
+                // Stored as the number the getter reads back: 0, 1 or 2.
+                AppReg.Instance.EmployeeSiteBrowseMethod = (int)value;
             }
         }
 
@@ -346,7 +345,9 @@ namespace ADFinder.Features
 
                 m_photoForm.SetPhotoInfo(fName + " " + lName, phone, mobile);
 
-                m_photoForm.m_pictureBoxUserPhoto.Load(empInfoUrl);
+                // Image.FromFile takes the path as it is, so a backslash is made this system's
+                // separator.
+                m_photoForm.m_pictureBoxUserPhoto.Load(empInfoUrl.Replace('\\', System.IO.Path.DirectorySeparatorChar));
                 FillPictureBoxWithItsImage(m_photoForm.m_pictureBoxUserPhoto);
             }
             catch (Exception )
