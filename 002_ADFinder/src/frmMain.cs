@@ -66,7 +66,12 @@ namespace ADFinder
 			txtSearch.EnableControl();
 
 			m_interProcessNotifications = new InterProcessNotifications(this);
-			SyncManager.CreateInstance().SyncManagerMsg += new SyncManager.SyncManagerMsgEventHandler(OnSyncManagerMsg);
+			SyncManager syncManager = SyncManager.CreateInstance();
+			syncManager.SyncManagerMsg += new SyncManager.SyncManagerMsgEventHandler(OnSyncManagerMsg);
+			// The sync thread may have told its first state before this window listened.
+			ShowSyncState(new SyncManager.SyncMgrMsgEventArgs(syncManager.LocalDbsAreBusy
+				? SyncManager.SyncMgrMsgEventArgs.MsgType.NoneOftheLocalDbsIsSynced
+				: SyncManager.SyncMgrMsgEventArgs.MsgType.LocalDbsIsSyncedAndReady, -1));
 		}
 
 		private void InitializeComponent()

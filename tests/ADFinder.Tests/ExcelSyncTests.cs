@@ -17,9 +17,10 @@ namespace ADFinder.Tests
 
         /// <summary>
         /// Starts the program's SyncManager, asks it for a sync and waits until the thread reports
-        /// the local databases ready after that sync; returns the messages it sent.
+        /// the local databases ready (or the given state) after that sync; returns the messages it
+        /// sent.
         /// </summary>
-        private static List<MsgType> RunSync()
+        internal static List<MsgType> RunSync(MsgType waitFor = MsgType.LocalDbsIsSyncedAndReady)
         {
             TestEnv.SetStatic(typeof(SyncManager), "refSyncManager", null);
             List<MsgType> seen = new List<MsgType>();
@@ -32,7 +33,7 @@ namespace ADFinder.Tests
                     seen.Add(args.m_eMsgType);
                     if (args.m_eMsgType == MsgType.SyncInProgress && args.m_progressPercent == 0)
                         started = true;
-                    else if (started && args.m_eMsgType == MsgType.LocalDbsIsSyncedAndReady)
+                    else if (started && args.m_eMsgType == waitFor)
                         done = true;
                 }
             };

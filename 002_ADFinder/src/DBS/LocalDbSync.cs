@@ -237,9 +237,10 @@ namespace ADFinder.DBS
                         foreach (string szAdName in m_RemoteLocalColNamesList.Keys)
                         {
                             szKeyName = m_RemoteLocalColNamesList[szAdName];
-                            // A mapped column missing from the table, or a key missing from
-                            // hashVars, throws here, and the catch turns that into a dropped row.
-                            dt.Rows[r][szAdName] = hashVars[szKeyName];
+                            // As in the read loop, mapped columns missing from the table are left
+                            // out.
+                            if (dt.Columns.Contains(szAdName))
+                                dt.Rows[r][szAdName] = hashVars[szKeyName];
                         }
                         dt.Rows[r].AcceptChanges();
                     }

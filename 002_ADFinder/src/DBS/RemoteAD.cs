@@ -142,8 +142,9 @@ namespace ADFinder.DBS
                                   + " FROM '" + _LDAPConnString + "' WHERE  objectClass='user' or objectClass='contact'";
 
                 // Searchscope 2 searches the whole subtree. Timeout and paging are set on the
-                // command before Execute; results are not cached.
-                m_cmd.Properties["Page Size"].Value = 1;
+                // command before Execute; results are not cached. A page of 1000 objects (the
+                // directory's usual maximum) keeps the round trips few.
+                m_cmd.Properties["Page Size"].Value = 1000;
                 m_cmd.Properties["Timeout"].Value = 12000;
                 m_cmd.Properties["Searchscope"].Value = 2;
                 m_cmd.Properties["Cache Results"].Value = false;

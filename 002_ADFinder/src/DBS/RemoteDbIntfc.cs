@@ -140,10 +140,10 @@ namespace ADFinder.DBS
                         case "directReports":
                             if (objNewValue.ToString().Length >= 1)
                             {
-                                // Assumes the value is an object array; only its first entry is
+                                // The directory gives an object array; only its first entry is
                                 // used, cut down to the first piece, so "CN=Ann Lee,OU=IT" gives
                                 // "Ann".
-                                object[] objNewDirectValue = (Object[])objNewValue;
+                                object[] objNewDirectValue = (Object[])rowRecord[i];
                                 if (objNewDirectValue.Length >= 1)
                                 {
                                     string[] separator = { "CN=", " ", "," };
@@ -242,7 +242,8 @@ namespace ADFinder.DBS
 
         /// <summary>
         /// Columns are added only when bIsAutoIncID is true: a 0-based Int64 "id" followed by one
-        /// string column per name. With false the table has no columns. Any failure is logged and
+        /// column per name, holding each value as the source gives it (a multi-valued directory
+        /// attribute stays an array). With false the table has no columns. Any failure is logged and
         /// null is returned.
         /// </summary>
         public DataTable CreatDataTableTemplate(String szTableName, Object[] dtColumunsNames, Boolean bIsAutoIncID)
@@ -260,7 +261,7 @@ namespace ADFinder.DBS
                     for (int i = 0; i < dtColumunsNames.Length; i++)
                     {
                         String szColName = dtColumunsNames[i].ToString();
-                        dtUsers.Columns.Add(szColName, typeof(System.String));
+                        dtUsers.Columns.Add(szColName, typeof(System.Object));
                     }
                 }
                 dtUsers.AcceptChanges();

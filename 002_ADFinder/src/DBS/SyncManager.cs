@@ -618,6 +618,7 @@ namespace ADFinder.DBS
                     if (rdb.Open() == false && rdb.IsDataSourceMandatoryForSyncOperationAsWhole())
                     {
                         m_bAvoidSyncRemoteSourceNotAccessible = true;
+                        NotifySyncProgress(SyncMgrMsgEventArgs.MsgType.AdDomainNotFound, -1);
                     }
                     rdb.Dispose(true);
 

@@ -238,7 +238,7 @@ namespace ADFinder.Features
                             else
                                 return null;
                         }
-                        last_evalResult = 1;
+                        // A true condition leaves the result as it was, so (false)&(true) stays false.
                     }
                     else if (logOp == LogicOperator.Or)
                     {
@@ -303,10 +303,12 @@ namespace ADFinder.Features
                     break;
                 }
 
-                if (subString != null)
+                // An unclosed '(' ends the scan; the rule is then ignored.
+                if (subString == null)
                 {
-                    alArgs.Add(subString);
+                    return null;
                 }
+                alArgs.Add(subString);
                 if (last_paranthesisIdx + 2 < strLen)
                 {
                     if ((cInput[last_paranthesisIdx + 2] == '|') || (cInput[last_paranthesisIdx + 2] == '&'))
