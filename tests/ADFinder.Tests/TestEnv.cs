@@ -42,6 +42,8 @@ namespace ADFinder.Tests
         /// <summary>A new AppReg over the settings tree as it stands, as the next start would make.</summary>
         public static AppReg ReloadAppReg()
         {
+            // The employee card's templates and form are statics that a sync or a window changed.
+            typeof(ADFinder.Features.EmployeeInfo).TypeInitializer.Invoke(null, null);
             SetStatic(typeof(AppReg), "refAppReg", null);
             SetStatic(typeof(LocalDbConfig), "m_inst", null);
             SetStatic(typeof(RemoteDbConfig), "m_inst", null);
