@@ -198,10 +198,7 @@ namespace ADFinder.ADServices
 							}
 							break;
 						case TypeSearchState.ByWildCard_CN:
-							// The login name is escaped here and then escaped again with wildcards
-							// kept on the next line. A backslash in the name therefore ends up
-							// doubled in the filter.
-							if (loginCN.Length == 0) loginCN = "*"+EscapeLdapFilterValue(System.Environment.UserName, false)+"*";
+							if (loginCN.Length == 0) loginCN = "*"+System.Environment.UserName+"*";
 							sysFilter = "(&" + m_searchFilterPath + "(objectClass=user)(cn=" + EscapeLdapFilterValue(loginCN, true) + "))";
 							break;
 						case TypeSearchState.Ouit:
