@@ -79,6 +79,8 @@ namespace ADFinder
 			m_menu.Items.Add("Export", null, delegate { ExportSearchResult(); });
 			if (AppReg.Instance.IsAdmin != 0)
 				m_menu.Items.Add("Settings", null, delegate { OpenSettings(); });
+			if (AppReg.Instance.IsPersonalInfoUpdate != 0)
+				m_menu.Items.Add("Personal details", null, delegate { OpenPersonalDetails(); });
 			m_menu.Items.Add(new ToolStripSeparator());
 			m_menu.Items.Add("Exit", null, delegate { Shutdown(false, false); });
 
@@ -387,6 +389,12 @@ namespace ADFinder
 				}
 			};
 			dlg.Show(this);
+		}
+
+		/// <summary>The user's own directory entry; the dialog's OK writes the changes.</summary>
+		private void OpenPersonalDetails()
+		{
+			new ADServices.PersonalDetailsForm().Show(this);
 		}
 
 		#endregion

@@ -299,7 +299,7 @@ namespace ADFinder.DBS
             return (true);
         }
 
-        private String GetLDAPConnString(String szDomainName)
+        static public String GetLDAPConnString(String szDomainName)
         {
             String szLDAPConnString = "LDAP://" + szDomainName;
             return (szLDAPConnString);

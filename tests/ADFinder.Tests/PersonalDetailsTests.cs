@@ -1,0 +1,94 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using ADFinder.ADServices;
+using Xunit;
+
+namespace ADFinder.Tests
+{
+    public class PersonalDetailsTests
+    {
+        /// <summary>The directory stand-in with Data/personal.ldif, its person signed in as signInName.</summary>
+        private static DirectoryStandIn StartDirectory(string signInName)
+        {
+            string ldif = Path.GetTempFileName();
+            try
+            {
+                File.WriteAllText(ldif, string.Format(File.ReadAllText(Path.Combine(TestEnv.BaseDir, "Data", "personal.ldif")), signInName));
+                return new DirectoryStandIn(ldif);
+            }
+            finally
+            {
+                File.Delete(ldif);
+            }
+        }
+
+        /// <summary>A main window over the stand-in, and the dialog opened from its menu.</summary>
+        private static PersonalDetailsForm OpenDetails(DirectoryStandIn directory, out frmMain form)
+        {
+            AppReg reg = TestEnv.FreshAppReg("\"AD_DOMAIN01\"=\"" + directory.Domain + "\"");
+            reg.Sys_IsUserFirstSearchDone = true;
+            form = MainWindowTests.OpenMainWindow();
+            ContextMenuStrip menu = (ContextMenuStrip)TestEnv.GetField(form, "m_menu");
+            menu.Items.Cast<ToolStripItem>().Single(i => i.Text == "Personal details").PerformClick();
+            PersonalDetailsForm dlg = Application.OpenForms.OfType<PersonalDetailsForm>().Single();
+            MainWindowTests.PumpUntil(() => false, 200);
+            return dlg;
+        }
+
+        [Fact]
+        public void OkWritesAChangedPhoneNumberToTheUsersOwnEntry()
+        {
+            using (DirectoryStandIn directory = StartDirectory(Environment.UserName))
+            {
+                frmMain form = null;
+                try
+                {
+                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
+                    Assert.Equal("Pat Example", AppReg.Instance.AD_UserName_CN);
+                    DataGridView grid = (DataGridView)TestEnv.GetField(dlg, "gridDetails");
+                    DataGridViewRow phone = grid.Rows.Cast<DataGridViewRow>().Single(r => "telephoneNumber".Equals(r.Cells[0].Value));
+                    Assert.Equal("+1 555 0100", phone.Cells[1].Value);
+
+                    phone.Cells[1].Value = "+1 555 0199";
+                    ((Button)TestEnv.GetField(dlg, "btnOK")).PerformClick();
+                    Assert.True(MainWindowTests.PumpUntil(() => dlg.IsDisposed, 3000));
+
+                    string entry = directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example (sAMAccountName=" + Environment.UserName + ") telephoneNumber");
+                    Assert.Contains("telephoneNumber: +1 555 0199", entry);
+                    Assert.DoesNotContain("+1 555 0100", entry);
+                }
+                finally
+                {
+                    if (form != null)
+                        MainWindowTests.Close(form);
+                }
+            }
+        }
+
+        [Fact]
+        public void AUserNotInTheDirectoryFindsNoEntryAndWritesNothing()
+        {
+            using (DirectoryStandIn directory = StartDirectory("not-" + Environment.UserName))
+            {
+                string before = directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example");
+                frmMain form = null;
+                try
+                {
+                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
+                    Assert.Equal(0, ((DataGridView)TestEnv.GetField(dlg, "gridDetails")).Rows.Count);
+                    Assert.False(((Button)TestEnv.GetField(dlg, "btnOK")).Enabled);
+                    Assert.Equal("", AppReg.Instance.AD_UserName_CN);
+                    dlg.Close();
+                }
+                finally
+                {
+                    if (form != null)
+                        MainWindowTests.Close(form);
+                }
+                Assert.Equal(before, directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example"));
+            }
+        }
+    }
+}
