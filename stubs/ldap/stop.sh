@@ -1,6 +1,6 @@
 #!/bin/sh
-# Stops the Active Directory stand-in that start.sh started on PORT (default 3389) and
-# removes its configuration and database folder.
+# Stops the Active Directory stand-in that start.sh started on PORT (default 3389), slapd and
+# the pass-through in front of it, and removes their configuration and database folder.
 #
 #   stop.sh [PORT]
 set -eu
@@ -8,6 +8,14 @@ set -eu
 PORT=${1:-3389}
 RUN="${TMPDIR:-/tmp}/adfinder-ldap-$PORT"
 PIDFILE="$RUN/slapd.pid"
+
+# The pass-through in front of slapd (adproxy.py), if it runs from this folder.
+if [ -f "$RUN/adproxy.pid" ]; then
+    PID=$(cat "$RUN/adproxy.pid")
+    if grep -q "$RUN/ldapi" "/proc/$PID/cmdline" 2>/dev/null; then
+        kill "$PID" 2>/dev/null || true
+    fi
+fi
 
 if [ ! -f "$PIDFILE" ]; then
     echo "ldap stand-in on port $PORT is not running"
