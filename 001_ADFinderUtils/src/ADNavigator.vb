@@ -92,7 +92,7 @@ Public Class ADNavigator
     End Function
 
     Public Function AddUser(ByVal cn As String, ByVal Password As String, Optional ByVal SecurityContext As Constants.ADSISecurityContext = Constants.ADSISecurityContext.FROM_CONFIG_FILE) As Boolean Implements IADNavigator.AddUser
-        Return AddUser(cn, Password, String.Empty, SecurityContext, String.Empty)
+        Return AddUser(cn, Password, String.Empty, SecurityContext)
     End Function
 
     Public Function AddUser(ByVal cn As String, ByVal Password As String, ByVal Location As String, ByVal SecurityContext As Constants.ADSISecurityContext, ByVal ParamArray Attributes() As String) As Boolean Implements IADNavigator.AddUser
@@ -163,8 +163,9 @@ Public Class ADNavigator
             ' Nothing is written until CommitChanges, so the attributes set below go to the
             ' directory together with the create.
             tmpObject = tmpObject.Children.Add("CN=" & cn, "user")
+            tmpObject.Properties("objectClass").Add("user")
             ' The two flag sets are combined with Or into one userAccountControl value.
-            tmpObject.Properties("userAccountControl").Add(AccountStatus Or AccountPasswordStatus)
+            tmpObject.Properties("userAccountControl").Add(CStr(AccountStatus Or AccountPasswordStatus))
 
             ' Each entry must be "name=value" and is split at the first '=', so
             ' "description=a=b" sets description to "a=b"; an entry without '=' makes
@@ -633,8 +634,10 @@ Public Class ADNavigator
             Select Case object_type
                 Case Constants.ADSIObjectTypes.OBJECT_GROUP
                     tmpObject = tmpObject.Children.Add("CN=" & object_cn, "Group")
+                    tmpObject.Properties("objectClass").Add("Group")
                 Case Constants.ADSIObjectTypes.OBJECT_OU
                     tmpObject = tmpObject.Children.Add("OU=" & object_cn, "organizationalUnit")
+                    tmpObject.Properties("objectClass").Add("organizationalUnit")
             End Select
 
             For intI = Attributes.GetLowerBound(0) To Attributes.GetUpperBound(0)

@@ -62,7 +62,7 @@ Public Class MenuBuilder
                     End If
                 End If
 
-            Else
+            ElseIf Not IsDBNull(oRow("url")) Then
                 url = CStr(oRow("url"))
                 If (String.Compare(url, page_name, True) = 0) Then
                     If UserMember.Tables(0).Select("cn='" & Replace(CStr(oRow("group_name")), "'", "''") & "'").Length > 0 Then

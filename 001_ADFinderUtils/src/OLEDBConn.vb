@@ -303,7 +303,7 @@ Public NotInheritable Class OLEDBConn
         oTbl.Columns.Add("member", GetType(Object))
         oTbl.Columns.Add("info", GetType(String))
 
-        Comm_DirectoryOleDb.CommandText = "SELECT cn,ADsPath,info FROM 'LDAP://" & _LDAPConnString & "' WHERE objectClass='group'  and cn='" & Replace(memberName, "'", "''") & "' and info like '%bublik%'"
+        Comm_DirectoryOleDb.CommandText = "SELECT cn,ADsPath,info FROM '" & _LDAPConnString & "' WHERE objectClass='group'  and cn='" & Replace(memberName, "'", "''") & "' and info like '%bublik%'"
 
         Comm_DirectoryOleDb.CommandType = CommandType.Text
         Adapt_DirectoryOleDb.SelectCommand = Comm_DirectoryOleDb
@@ -325,7 +325,7 @@ Public NotInheritable Class OLEDBConn
             oTbl.Columns.Add(prop_list(i), GetType(Object))
         Next
 
-        props = props.Remove(props.Length - 1, 1)
+        props = If(props Is Nothing, "ADsPath", props.Remove(props.Length - 1, 1))
         Comm_DirectoryOleDb.CommandText = "SELECT " & props & " FROM '" & _LDAPConnString & "' WHERE objectClass='user' and cn='" & Replace(cn, "'", "''") & "'"
         Comm_DirectoryOleDb.CommandType = CommandType.Text
         Adapt_DirectoryOleDb.SelectCommand = Comm_DirectoryOleDb
@@ -380,7 +380,7 @@ Public NotInheritable Class OLEDBConn
             oTbl.Columns.Add(PropertiesToLoad(i), GetType(Object))
         Next
         'Remove last comma
-        props = props.Remove(props.Length - 1, 1)
+        props = If(props Is Nothing, "ADsPath", props.Remove(props.Length - 1, 1))
         'Build command
         Command_line = "SELECT " & props & " FROM '" & _LDAPConnString & "' WHERE " & search_criteria
         'Set command text
@@ -409,7 +409,7 @@ Public NotInheritable Class OLEDBConn
             oTbl.Columns.Add(PropertiesToLoad(i), GetType(Object))
         Next
         'Remove last comma
-        props = props.Remove(props.Length - 1, 1)
+        props = If(props Is Nothing, "ADsPath", props.Remove(props.Length - 1, 1))
         'Build command
         If search_by_presented_path Then
             Command_line = "SELECT " & props & " FROM '" & search_path & "' WHERE " & search_criteria
@@ -446,7 +446,7 @@ Public NotInheritable Class OLEDBConn
             props = props & PropertiesToLoad(i) & ","
             oTbl.Columns.Add(PropertiesToLoad(i), GetType(Object))
         Next
-        props = props.Remove(props.Length - 1, 1)
+        props = If(props Is Nothing, "ADsPath", props.Remove(props.Length - 1, 1))
         Command_line = "SELECT " & props & " FROM '" & _LDAPConnString & "' WHERE objectClass='user' and " & search_criteria
         Comm_DirectoryOleDb.CommandText = Command_line
         Comm_DirectoryOleDb.CommandType = CommandType.Text
@@ -483,7 +483,7 @@ Public NotInheritable Class OLEDBConn
             oTbl.Columns.Add(PropertiesToLoad(i), GetType(Object))
         Next
         'Remove last comma
-        props = props.Remove(props.Length - 1, 1)
+        props = If(props Is Nothing, "ADsPath", props.Remove(props.Length - 1, 1))
         'Build command
         Command_line = "SELECT " & props & " FROM '" & _LDAPConnString & "' WHERE objectClass='user' and cn='" & Replace(cn, "'", "''") & "'"
         If givenName.Trim <> String.Empty Then
