@@ -43,6 +43,19 @@ namespace ADFinder
 				appUnhandledException.RegisterOnException(new AppUnhandledException.OnExceptionDelegate(mainForm.Shutdown));
 				mainForm.Shown += delegate { appUnhandledException.ApplicationStable = true; };
 				mainForm.Show();
+
+				// Asks again, or resends a stored request, once TrialSendInfo says it is due (an hour
+				// after "Remind me later" or a failed send). Stopped meanwhile, so that a tick inside
+				// the dialog's own message loop cannot open a second dialog.
+				System.Windows.Forms.Timer userInfoTimer = new System.Windows.Forms.Timer();
+				userInfoTimer.Interval = 60 * 1000;
+				userInfoTimer.Tick += delegate
+				{
+					userInfoTimer.Stop();
+					TrialSendInfo.Instance.SendUserInfo(appReg.IsFirstInstallation);
+					userInfoTimer.Start();
+				};
+				userInfoTimer.Start();
 				Application.Run();
 			}
 		}
