@@ -80,6 +80,9 @@ namespace ADFinder.Tests
         public void ExportWritesTheUiHeaderAndTheFoundRows()
         {
             LocalDbsSearcher searcher = NewSearcher(1, 0);
+            TestEnv.FillForeground(TestEnv.People(
+                new[] { "Bruno", "Lee", "", "", "bruno.lee@corp.example", "Finance, Audit", "blee" },
+                new[] { "Ann", "Lee", "", "", "ann@corp.example", "IT", "alee" }));
             searcher.FindUser("lee");
             string file = Path.Combine(TestEnv.BaseDir, "export.csv");
 
@@ -89,7 +92,7 @@ namespace ADFinder.Tests
             Assert.Equal(3, lines.Length);
             Assert.Contains("First Name", lines[0]);
             Assert.Contains("Last Name", lines[0]);
-            Assert.Contains("bruno.lee@corp.example", File.ReadAllText(file));
+            Assert.Contains("bruno.lee@corp.example,,\"Finance, Audit\",", File.ReadAllText(file));
             searcher.Close();
         }
     }

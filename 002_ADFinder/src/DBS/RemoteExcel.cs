@@ -695,7 +695,11 @@ namespace ADFinder.DBS
                     szRow = String.Empty;
                     foreach (var value in row.ItemArray)
                     {
-                        szRow = szRow + value.ToString() + ",";
+                        // A value holding a comma or a quote is quoted, so that it stays one field.
+                        string szValue = value.ToString();
+                        if (szValue.IndexOfAny(new char[] { ',', '"' }) >= 0)
+                            szValue = "\"" + szValue.Replace("\"", "\"\"") + "\"";
+                        szRow = szRow + szValue + ",";
                         ccnt++;
                     }
                     sw.WriteLine(szRow);
