@@ -333,12 +333,13 @@ namespace ADFinder
 				HideEmployeeCard();
 				gridResult.Rows.Clear();
 				m_gridRows.Clear();
+				bool[] inTable = Array.ConvertAll(m_gridDbsColNames, name => view.Table.Columns.Contains(name));
 				foreach (DataRowView row in view)
 				{
 					m_gridRows.Add(row.Row);
 					string[] values = new string[m_gridDbsColNames.Length];
 					for (int i = 0; i < values.Length; i++)
-						values[i] = row.Row.Table.Columns.Contains(m_gridDbsColNames[i]) ? row[m_gridDbsColNames[i]].ToString() : string.Empty;
+						values[i] = inTable[i] ? row[m_gridDbsColNames[i]].ToString() : string.Empty;
 					gridResult.AddRow(values);
 				}
 				lblFound.Text = m_searcher.ViewNumOfUsersFound + " found";
@@ -453,8 +454,8 @@ namespace ADFinder
 			base.OnShown(e);
 			if (!AppReg.Instance.Sys_IsUserFirstSearchDone)
 			{
+				// The search box runs the search, as it does for what is typed.
 				txtSearch.Text = AppReg.Instance.Sys_DefaultSearchString;
-				Search(txtSearch.Text);
 				AppReg.Instance.Sys_IsUserFirstSearchDone = true;
 			}
 			txtSearch.Focus();
