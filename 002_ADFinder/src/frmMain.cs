@@ -555,6 +555,8 @@ namespace ADFinder
 					lblSyncState.Text = "Domain found";
 					break;
 				case SyncManager.SyncMgrMsgEventArgs.MsgType.SyncInProgress:
+					if (args.m_progressPercent < 0)		// the sync stopped: the line stays
+						break;
 					int percent = Math.Max(0, Math.Min(100, args.m_progressPercent));
 					if (AppReg.Instance.SyncProgressGuiBar != 0)
 					{

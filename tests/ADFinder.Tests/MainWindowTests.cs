@@ -69,5 +69,33 @@ namespace ADFinder.Tests
                 Close(form);
             }
         }
+
+        [Fact]
+        public void AFailedSyncLeavesDomainNotFoundOnTheBottomLine()
+        {
+            TestEnv.FreshAppReg("\"AD_DOMAIN01\"=\"127.0.0.1:1/dc=corp,dc=example\"");
+            TestEnv.FillForeground(TestEnv.SamplePeople());
+
+            frmMain form = OpenMainWindow();
+            try
+            {
+                bool stopped = false;
+                SyncManager.CreateInstance().SyncManagerMsg += delegate (object sender, SyncManager.SyncMgrMsgEventArgs args)
+                {
+                    if (args.m_eMsgType == SyncManager.SyncMgrMsgEventArgs.MsgType.SyncInProgress && args.m_progressPercent < 0)
+                        stopped = true;
+                };
+                ContextMenuStrip menu = (ContextMenuStrip)TestEnv.GetField(form, "m_menu");
+                menu.Items[0].PerformClick();   // "Sync now"
+                Assert.True(PumpUntil(() => stopped, 20000));
+                // The window's own handler was called first and has queued its update.
+                PumpUntil(() => false, 200);
+                Assert.Equal("Domain not found", form.SyncStateText);
+            }
+            finally
+            {
+                Close(form);
+            }
+        }
     }
 }
