@@ -36,7 +36,7 @@ Public Class DirectoryStandIn
     End Property
 
     Private Shared Function RepoFile(relativePath As String) As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Dim dir As New DirectoryInfo(IO.Path.GetDirectoryName(GetType(DirectoryStandIn).Assembly.Location))
         While Not File.Exists(IO.Path.Combine(dir.FullName, "ADFinder.sln"))
             dir = dir.Parent
         End While
