@@ -79,7 +79,7 @@ Public Class ADCheck
         End Try
     End Function
 
-    Public Function IsAuthenticated(ByVal username As String, Optional ByVal password As String = "", Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.UPN) As Boolean Implements IADCheck.IsAuthenticated
+    Public Function IsAuthenticated(ByVal username As String, Optional ByVal password As String = Nothing, Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.UPN) As Boolean Implements IADCheck.IsAuthenticated
         Dim Result As Boolean = False
 
         Try
@@ -125,10 +125,15 @@ Public Class ADCheck
                 For Each colData In Retrieved.Properties(AttributesArr(y))
                     startPoint = CStr(colData).IndexOf("=", 1)
                     endPoint = CStr(colData).IndexOf(",", 1)
+                    ' A comma escaped as "\," belongs to the name; a value with no comma ends there.
+                    Do While endPoint > 0 AndAlso CStr(colData).Chars(endPoint - 1) = "\"c
+                        endPoint = CStr(colData).IndexOf(",", endPoint + 1)
+                    Loop
+                    If endPoint = -1 Then endPoint = CStr(colData).Length
                     If startPoint = -1 Then
                         sbValue.Append(CStr(colData))
                     Else
-                        sbValue.Append(CStr(colData).Substring((startPoint + 1), (endPoint - startPoint - 1)))
+                        sbValue.Append(CStr(colData).Substring((startPoint + 1), (endPoint - startPoint - 1)).Replace("\,", ","))
                         sbValue.Append("|")
                     End If
                 Next
@@ -192,7 +197,7 @@ Public Class ADCheck
         Return UserName
     End Function
 
-    Protected Overridable Function CheckIfExist(ByVal username As String, Optional ByVal password As String = "", Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.CN) As Boolean
+    Protected Overridable Function CheckIfExist(ByVal username As String, Optional ByVal password As String = Nothing, Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.CN) As Boolean
         Dim CurrentUser As New DirectoryEntry()
         Dim Retrieved As SearchResult
         Dim dSearch As New DirectorySearcher(CurrentUser)
@@ -209,7 +214,9 @@ Public Class ADCheck
 
         CurrentUser.Path = _LDAPPath
 
-        If password = String.Empty Then
+        ' Only a call without a password looks the user up with the account of ADConfig.xml; a
+        ' password given empty authenticates no one.
+        If password Is Nothing Then
             CurrentUser.Username = ConfigReader.ADUsername
             CurrentUser.Password = ConfigReader.ADpassword
 
@@ -218,6 +225,8 @@ Public Class ADCheck
             Else
                 dSearch.Filter = "userPrincipalName=" + EscapeLdapFilter(username)
             End If
+        ElseIf password = String.Empty Then
+            Return False
         Else
             CurrentUser.Username = Domain & "\" & username
             CurrentUser.Password = password

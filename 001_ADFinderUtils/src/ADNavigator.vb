@@ -169,7 +169,7 @@ Public Class ADNavigator
 
             ' Each entry must be "name=value" and is split at the first '=', so
             ' "description=a=b" sets description to "a=b"; an entry without '=' makes
-            ' Substring throw. Only the exact name samAccountName, after trimming, suppresses
+            ' Substring throw. The name samAccountName, in any case after trimming, suppresses
             ' the default, and values that are blank after trimming are skipped.
             For intI = Attributes.GetLowerBound(0) To Attributes.GetUpperBound(0)
 
@@ -177,7 +177,7 @@ Public Class ADNavigator
                 strValue = Attributes(intI).Substring(Attributes(intI).IndexOf("=") + 1)
 
                 'it is obligatory to have samaccountname ..
-                If strAttribute.Trim.CompareTo("samAccountName") = 0 Then
+                If String.Compare(strAttribute.Trim, "samAccountName", True) = 0 Then
                     blnFoundSAMAccountName = True
                 End If
 
@@ -646,7 +646,7 @@ Public Class ADNavigator
                 strValue = Attributes(intI).Substring(Attributes(intI).IndexOf("=") + 1)
 
                 'it is obligatory to have samaccountname, so just check if attribusr were passed in function, or not 
-                If strAttribute.Trim.CompareTo("samAccountName") = 0 Then
+                If String.Compare(strAttribute.Trim, "samAccountName", True) = 0 Then
                     blnFoundSAMAccountName = True
                 End If
 
@@ -948,13 +948,18 @@ Public Class ADNavigator
                         ' never taken as the separator.
                         Offset1 = CStr(item).IndexOf("=", 1)
                         Offset2 = CStr(item).IndexOf(",", 1)
+                        ' A comma escaped as "\," belongs to the name, as in "CN=Lee\, Ann".
+                        Do While Offset2 > 0 AndAlso CStr(item).Chars(Offset2 - 1) = "\"c
+                            Offset2 = CStr(item).IndexOf(",", Offset2 + 1)
+                        Loop
                         ' A value without '=' ends the scan for this property; its later
                         ' values are dropped, but the element is still written, possibly
                         ' empty.
                         If Offset1 = -1 Then Exit For
-                        ' A value that has '=' must also have a comma after it, because
-                        ' Offset2 = -1 gives a negative length and Substring throws.
-                        auxstringbuffer.Append("<NODE_VAL>" & CStr(item).Substring(Offset1 + 1, Offset2 - Offset1 - 1) & "</NODE_VAL>")
+                        ' A value with '=' and no comma after it is kept to its end.
+                        If Offset2 = -1 Then Offset2 = CStr(item).Length
+                        ' The name is escaped as XML text, so "&" or "<" in it still loads.
+                        auxstringbuffer.Append("<NODE_VAL>" & System.Security.SecurityElement.Escape(CStr(item).Substring(Offset1 + 1, Offset2 - Offset1 - 1).Replace("\,", ",")) & "</NODE_VAL>")
                     Next
 
                     ' Each requested property name becomes an element name, so it must be a

@@ -74,7 +74,9 @@ Public Class ConfigReader
         settings.DtdProcessing = DtdProcessing.Ignore
         settings.XmlResolver = Nothing
         ' Read the xml file to get object
-        CE = CType(SerClass.Deserialize(XmlReader.Create(fsc, settings)), ConfigElements)
+        Using fsc
+            CE = CType(SerClass.Deserialize(XmlReader.Create(fsc, settings)), ConfigElements)
+        End Using
         SyncLock _ADUsername
             _ADUsername = CE.username
         End SyncLock

@@ -3,10 +3,11 @@ Imports System.Web
 Public Interface IADCheck
     Function IsAuthenticated(ByVal cert As HttpClientCertificate) As Boolean
     ''' <summary>
-    ''' Password and Domain default to empty strings and select_flag to UPN, so a call with only a
-    ''' username uses all three defaults.
+    ''' Password defaults to Nothing, Domain to an empty string and select_flag to UPN. A call with
+    ''' only a username looks the user up with the account of ADConfig.xml; an empty password
+    ''' authenticates no one.
     ''' </summary>
-    Function IsAuthenticated(ByVal username As String, Optional ByVal password As String = "", Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.UPN) As Boolean
+    Function IsAuthenticated(ByVal username As String, Optional ByVal password As String = Nothing, Optional ByVal Domain As String = "", Optional ByVal select_flag As Constants.ADSIAccountSelectFlag = Constants.ADSIAccountSelectFlag.UPN) As Boolean
     Function AuthenticateUser(ByVal LoginName As String, ByVal Password As String, ByVal UserDomain As String) As Boolean
     ''' <summary>
     ''' Because PropertiesToLoad is a ParamArray, calling with no names passes an empty array rather

@@ -102,6 +102,9 @@ Public Class MenuBuilder
         ' DirectorySearcher defaults to Subtree scope, so the OU is found at any depth below the
         ' menu root.
         Src = oSearcher.FindOne()
+        If Src Is Nothing Then
+            Throw New ADException(ApplicationName & " not found.", -116)
+        End If
 
         oEntry = Src.GetDirectoryEntry
         oEntry.Username = _LDAPUser

@@ -108,6 +108,8 @@ Public NotInheritable Class OLEDBConn
             End If
             'Populate LDAP connection string
             _LDAPConnString = "LDAP://" & CStr(DefaultDomainName)
+            oConn = New OleDbConnection("Provider=ADSDSOObject; ADSI Flag=" + CType(Constants.ADS_AUTHENTICATION_ENUM.ADS_SECURE_AUTHENTICATION, Integer).ToString)
+            oConn.Open()
         Catch ex As Exception
             Throw New ADException("Can't open connection to directory. " & ex.Message, ADException.ADErrorCode.ErrorOpeningConnection, ex)
         End Try
@@ -267,6 +269,14 @@ Public NotInheritable Class OLEDBConn
         oTbl.AcceptChanges()
         Dim dataview As System.Data.DataView = New System.Data.DataView(oTbl)
         Dim w() As String = memberName.Split(New [Char]() {","c, "="c})
+
+        ' A group already on the way up from the user closes a membership cycle: it is not read again.
+        Dim ancestors() As DataRow = oTbl.Select("id=" & parent_id)
+        Do While ancestors.Length > 0
+            If String.Compare(CStr(ancestors(0)("cn")), w(Array.IndexOf(w, "CN") + 1), True) = 0 Then Exit Sub
+            If IsDBNull(ancestors(0)("parent_id")) Then Exit Do
+            ancestors = oTbl.Select("id=" & CStr(ancestors(0)("parent_id")))
+        Loop
 
         j = dataview.Count()
         Comm_DirectoryOleDb.CommandText = "SELECT memberOf,cn,ADsPath,info,url FROM '" & _LDAPConnString & "'  WHERE objectClass='group' and (cn='" & Replace(w(Array.IndexOf(w, "CN") + 1), "'", "''") & "')"

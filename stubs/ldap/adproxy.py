@@ -8,7 +8,8 @@
 #   name that finds none, or several, goes on as it is and slapd refuses it.
 # - DNs held in attributes (member, memberOf, manager, ...) of search results: slapd writes
 #   those it stored through LDAP with lower-case types (cn=...,ou=...), AD with capitals
-#   (CN=...,OU=...), as the sample directory has them. They are handed out as AD writes them.
+#   (CN=...,OU=...), as the sample directory has them, and slapd escapes a comma in a value
+#   as \2C, AD as \,. They are handed out as AD writes them.
 # - distinguishedName: AD keeps it on every entry, always the entry's DN; slapd has only what
 #   was written (nothing on entries made through LDAP, the old DN after a move). A search that
 #   asks for it, or for all attributes, gets the entry's DN there.
@@ -62,13 +63,17 @@ def lookup(name):
 
 
 def ad_style(dn):
-    """The DN with its attribute types in capitals; values, escapes included, as they are."""
+    """The DN with its attribute types in capitals and a special character that slapd escapes
+    in hex (\\2C) escaped as AD does (\\,); the rest of the values as they are."""
     out, in_type, i = [], True, 0
     while i < len(dn):
         c = dn[i]
         if in_type:
             in_type = c != "="
             out.append(c.upper())
+        elif c == "\\" and dn[i + 1:i + 3].upper() in ("2C", "2B", "22", "5C", "3C", "3E", "3B", "3D"):
+            out.append("\\" + chr(int(dn[i + 1:i + 3], 16)))
+            i += 2
         elif c == "\\":
             out.append(dn[i:i + 2])
             i += 1

@@ -13,6 +13,7 @@ Public Class ADCheckTests
     Public Sub IsAuthenticatedTakesTheRightPasswordOnly()
         Assert.True(New ADCheck(_dir.Path).IsAuthenticated("jsmith@corp.example", "Secret123", "CORP"))
         Assert.False(New ADCheck(_dir.Path).IsAuthenticated("jsmith@corp.example", "Secret124", "CORP"))
+        Assert.False(New ADCheck(_dir.Path).IsAuthenticated("jsmith@corp.example", "", "CORP"))
     End Sub
 
     <Fact>

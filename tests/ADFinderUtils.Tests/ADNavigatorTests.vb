@@ -26,6 +26,17 @@ Public Class ADNavigatorTests
     End Sub
 
     <Fact>
+    Public Sub AGivenLogonNameIsKeptAndGetUserXMLGivesWholeNames()
+        Assert.True(_nav.AddUser("Test Xml", "", "(ou=People)", Context, "sAMAccountName=txml", "memberOf=CN=Lee\, Ann & Co,OU=People,DC=corp,DC=example"))
+        Try
+            Assert.Equal("txml", _nav.GetUserCollection("(cn=Test Xml)", Context, "sAMAccountName")("sAMAccountName").Value)
+            Assert.Equal("Lee, Ann & Co", _nav.GetUserXML("(cn=Test Xml)", Context, "memberOf").SelectSingleNode("/ROOT/memberOf/NODE_VAL").InnerText)
+        Finally
+            _nav.DeleteUser("(cn=Test Xml)", Context)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MoveObjectPutsTheEntryUnderTheDestination()
         Assert.True(_nav.AddUser("Test Moved", "", "(ou=People)", Context, "sn=Moved"))
 

@@ -23,6 +23,28 @@ Public Class OLEDBConnTests
     End Sub
 
     <Fact>
+    Public Sub GetMemberOfDSReadsEachGroupOfAMembershipCycleOnce()
+        Dim nav As New ADNavigator(_dir.Path)
+        Const Context As Constants.ADSISecurityContext = Constants.ADSISecurityContext.IMPERSONATE_CURRENT_USER
+        Assert.True(nav.CreateObject("Cycle A", "(ou=Groups)", Constants.ADSIObjectTypes.OBJECT_GROUP, Context, "memberOf=CN=Cycle B,OU=Groups,DC=corp,DC=example"))
+        Assert.True(nav.CreateObject("Cycle B", "(ou=Groups)", Constants.ADSIObjectTypes.OBJECT_GROUP, Context, "memberOf=CN=Cycle A,OU=Groups,DC=corp,DC=example"))
+        Assert.True(nav.AddUser("Test Cycle", "", "(ou=People)", Context, "memberOf=CN=Cycle A,OU=Groups,DC=corp,DC=example"))
+        Try
+            Using conn As New OLEDBConn(_dir.Path)
+                Dim names As New List(Of String)
+                For Each row As DataRow In conn.GetMemberOfDS("Test Cycle").Tables("UsersTbl").Rows
+                    names.Add(CStr(row("cn")))
+                Next
+                Assert.Equal({"Test Cycle", "Cycle A", "Cycle B"}, names)
+            End Using
+        Finally
+            nav.DeleteUser("(cn=Test Cycle)", Context)
+            nav.DeleteUser("(cn=Cycle A)", Context)
+            nav.DeleteUser("(cn=Cycle B)", Context)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetAllUsersListsUsersAndContacts()
         Using conn As New OLEDBConn(_dir.Path)
             Dim users As DataTable = conn.GetAllUsers()
