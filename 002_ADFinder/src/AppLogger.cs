@@ -94,8 +94,8 @@ namespace ADFinder
                 {
                     FileInfo fi = new FileInfo(poolEntry.logFileNamePath);
                     // The length is in bytes, plus 2 for the leading CRLF. For example, an empty
-                    // file counts as 2.
-                    poolEntry.m_logFileSize = fi.Length + 2;
+                    // file, or one that could not be created, counts as 2.
+                    poolEntry.m_logFileSize = (fi.Exists ? fi.Length : 0) + 2;
                     // Selection accepts files below the limit minus 50, while rollover happens at
                     // the limit plus 50. A file that triggered rollover therefore is not picked
                     // again on the next start.
@@ -345,21 +345,25 @@ namespace ADFinder
         }
         static void LogMsg(string lm)
         {
-            if (m_logWriter != null)
+            // One thread at a time writes, counts and rolls over to the next file.
+            lock (LoggerFilePool)
             {
-                m_logWriter.WriteLine(lm);
-                // The writer is flushed after every line, so a crash loses at most the line being
-                // written.
-                m_logWriter.Flush();
-                // The count adds 2 for the CRLF that WriteLine appends. For example, a 98
-                // character line adds 100.
-                m_LogFileSize += lm.Length + 2;
-                if (m_LogFileSize >= LOG_FILE_FULL_SIZE + 50)
+                if (m_logWriter != null)
                 {
-                    // The final count is stored on the outgoing entry before switching to the next
-                    // file.
-                    m_CurrentLogFile.m_logFileSize = m_LogFileSize;
-                    SelectFileFromPool(false);
+                    m_logWriter.WriteLine(lm);
+                    // The writer is flushed after every line, so a crash loses at most the line being
+                    // written.
+                    m_logWriter.Flush();
+                    // The count adds 2 for the CRLF that WriteLine appends. For example, a 98
+                    // character line adds 100.
+                    m_LogFileSize += lm.Length + 2;
+                    if (m_LogFileSize >= LOG_FILE_FULL_SIZE + 50)
+                    {
+                        // The final count is stored on the outgoing entry before switching to the next
+                        // file.
+                        m_CurrentLogFile.m_logFileSize = m_LogFileSize;
+                        SelectFileFromPool(false);
+                    }
                 }
             }
         }
@@ -394,28 +398,32 @@ namespace ADFinder
         /// </summary>
         public static void Close()
         {
-            //try to close all log files in pool
-            foreach (PoolElement poolEntry in LoggerFilePool)
+            // Taken as LogMsg takes it, so no line is written to a writer being closed.
+            lock (LoggerFilePool)
             {
-                try
+                //try to close all log files in pool
+                foreach (PoolElement poolEntry in LoggerFilePool)
                 {
-                    if (poolEntry.m_logWriter != null)
+                    try
                     {
-                        poolEntry.m_logWriter.Close();
-                        poolEntry.m_logWriter.Dispose();
-                        poolEntry.m_logWriter = null;
+                        if (poolEntry.m_logWriter != null)
+                        {
+                            poolEntry.m_logWriter.Close();
+                            poolEntry.m_logWriter.Dispose();
+                            poolEntry.m_logWriter = null;
+                        }
                     }
+                    catch { }
                 }
-                catch { }
-            }
 
-            // m_logWriter is the same object as the current entry's writer, which the loop above
-            // has already closed. This block only clears the static field.
-            if (m_logWriter != null)
-            {
-                m_logWriter.Close();
-                m_logWriter.Dispose();
-                m_logWriter = null;
+                // m_logWriter is the same object as the current entry's writer, which the loop above
+                // has already closed. This block only clears the static field.
+                if (m_logWriter != null)
+                {
+                    m_logWriter.Close();
+                    m_logWriter.Dispose();
+                    m_logWriter = null;
+                }
             }
         }  //close
         

@@ -266,6 +266,7 @@ namespace ADFinder
 
                 }
             }
+            regKey.Close();
 
         }
 
@@ -343,6 +344,7 @@ namespace ADFinder
                             string line = '\"' + valueName + "\"=\"" + ValueContent + '\"'; //as reg file format
                             sw.WriteLine(line);
                         }
+                        regKey.Close();
                     }
                 }
                 else

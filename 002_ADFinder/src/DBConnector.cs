@@ -181,6 +181,7 @@ namespace ADFinder
 				}
 				catch(Exception E)
 				{
+					success = false;
 					if (SyncProgress != null)
 						SyncProgress(caller, "Exception occured.", 0, false, E);
 				}
@@ -251,9 +252,9 @@ namespace ADFinder
 				string[] criteria = SplitCriteria(searchString.Trim());
 				for(int i = 0; i < criteria.Length; i++)
 				{
-					// srchCombiner is not reset here, so it starts as " OR " from the second word
-					// on; the leading OR is only avoided when the first enabled field is Name.
+					// Each word's clauses start without a combiner, whichever field is enabled first.
 					srchFilter = string.Empty;
+					srchCombiner = string.Empty;
 
 					if (FinderRegistry.SiSearchBy_Name == 1)
 					{
@@ -317,7 +318,9 @@ namespace ADFinder
 				{
 					// Restricts results to people with a phone that does not contain the text
 					// DELETE.
-					filter += " AND (Phone <> '') AND (Phone not like '%DELETE%')";
+					if (filter != string.Empty)
+						filter += " AND ";
+					filter += "(Phone <> '') AND (Phone not like '%DELETE%')";
 				}
 
 

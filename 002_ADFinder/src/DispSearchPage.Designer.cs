@@ -80,6 +80,10 @@ namespace ADFinder
                 {
                     System.Windows.Forms.RadioButton rb = new System.Windows.Forms.RadioButton();
                     rb.CheckAlign = System.Drawing.ContentAlignment.MiddleCenter;
+                    // The buttons share one panel, so each one toggles on its own instead of
+                    // unchecking all the others.
+                    rb.AutoCheck = false;
+                    rb.Click += delegate { rb.Checked = !rb.Checked; };
                     rb.TabIndex = 0;
                     tableLayoutPanel.Controls.Add(rb, colIdx, rowIdx);
                 }
@@ -89,7 +93,7 @@ namespace ADFinder
         private void SetTableLayoutCoiumns(System.Windows.Forms.TableLayoutPanel tableLayoutPanel, string[] columnsNames)
         {
             int columnsCount = columnsNames.Length;
-            tableLayoutPanel.ColumnCount = columnsCount + 1;
+            tableLayoutPanel.ColumnCount = columnsCount;
 
             for (int colIdx = 0; colIdx < columnsCount; colIdx++)
             {

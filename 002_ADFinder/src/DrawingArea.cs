@@ -103,8 +103,8 @@ public abstract class DrawingArea : Panel
         Size      size       = new Size(width, height);
         Rectangle rectangle  = new Rectangle(position, size);
         
-        // Each call creates a new Font that is never disposed, so its GDI handle stays open until
-        // finalization.
+        // Each call creates a new Font, released once the text is drawn.
         graphics.DrawString(text, font, color, rectangle);
+        font.Dispose();
     }
 }

@@ -557,7 +557,10 @@ namespace ADFinder
             // SetDefaultValueInRegistry writes exactly the entries of hTable.
             SetDefaultValue();
 
-            regKey = RegOpenSubKey(APP_REGISTERY_HIVE,true);
+            // A hive the user may not write (HKEY_LOCAL_MACHINE without admin rights) leaves
+            // regKey null, and the defaults are used.
+            try { regKey = RegOpenSubKey(APP_REGISTERY_HIVE,true); }
+            catch (System.Exception) { regKey = null; }
             
             // Starts as true so that a missing key, or an exception during the version check,
             // leads to creating the key and writing defaults.
@@ -581,6 +584,7 @@ namespace ADFinder
                     if (strCurrentAppVersion.CompareTo (strRegPrjVersion)!=0)
                     {
                         (m_bCurrentUser ? Registry.CurrentUser : Registry.LocalMachine).DeleteSubKeyTree(APP_REGISTERY_HIVE);
+                        regKey.Close();
 
                         // The handle in regKey still refers to the deleted key, so a new one must
                         // be created below before any value is written.
@@ -601,15 +605,16 @@ namespace ADFinder
             // REG_PRODUCT_VERSION is written too, so the next start keeps the values.
             if(bDeepCreate)
             {
-                regKey  = RegCreateSubKey(APP_REGISTERY_HIVE);
+                try { regKey  = RegCreateSubKey(APP_REGISTERY_HIVE); }
+                catch (System.Exception) { regKey = null; }
                 if(regKey!=null)
                 {
                     SetDefaultValueInRegistry();
                 }
             }
 
-            // Runs on every path. If the key could not be opened or created, regKey is null, the
-            // outer catch swallows the failure, and only the in-memory defaults are used.
+            // Runs on every path. If the key could not be opened or created, regKey is null,
+            // LoadValues swallows the failure, and only the in-memory defaults are used.
             LoadValues();
         }
 

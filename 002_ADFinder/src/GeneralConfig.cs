@@ -129,13 +129,13 @@ namespace ADFinder
 
         /// <summary>
         /// Moves the floating picker over the cell under the pointer and preloads it with that
-        /// cell's text. Header cells (index -1) are ignored.
+        /// cell's text. Header cells (index -1) and the read-only name column (0) are ignored.
         /// </summary>
         private void dgv1General_CellMouseEnter(object sender, DataGridViewCellEventArgs e)
         {
             int curRowIdx = e.RowIndex;
             int curColIdx = e.ColumnIndex;
-            if (curRowIdx <= -1 || curColIdx <= -1) return;
+            if (curRowIdx <= -1 || curColIdx <= 0) return;
 
             Object val = dgv1General.Rows[curRowIdx].Cells[curColIdx].Value;
             string strVal = string.Empty;

@@ -20,11 +20,10 @@ namespace ADFinder
 
         private frmMain m_parentForm;
 
-            private ManualResetEvent m_exitInterProcessThreadEvent;
+            // Made with the object, so a call to exitInterProcessThread before the worker thread
+            // waits on it is not lost.
+            private ManualResetEvent m_exitInterProcessThreadEvent = new ManualResetEvent(false);   // This event signals that this thread needs to end
 
-        /// <summary>
-        /// A call made before the worker thread has created the event does nothing.
-        /// </summary>
         public void exitInterProcessThread()
         {
             if (m_exitInterProcessThreadEvent != null)
@@ -78,7 +77,6 @@ namespace ADFinder
         private void InterProcessNotificationsThreadProc()
         {
             bool bContinueWaiting = true;
-            m_exitInterProcessThreadEvent = new ManualResetEvent(false);   // This event signals that this thread needs to end
 
             // Create events if they were not there
             bool bPrevCreated;

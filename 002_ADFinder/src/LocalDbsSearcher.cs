@@ -407,7 +407,8 @@ namespace ADFinder
 			{
 				int currentNumOfChars   = szSerach.Length;
 				// True when the new string is shorter than the last one; a shorter query can only
-				// reuse the cache if that exact string was stored earlier.
+				// reuse the cache if that exact string was stored earlier, and a longer one only if
+				// it extends the last one.
 				bool bGrowingLen  = (currentNumOfChars < m_lastSearchStrLength);
 				bool bReturn              = false;
 
@@ -430,9 +431,13 @@ namespace ADFinder
 						this.SetCacheOff();
 					}
 				}
-				else
+				else if (szSerach.StartsWith(m_lastSearchStr, StringComparison.Ordinal))
 				{
 					bReturn = this.m_bSearchCacheActive;
+				}
+				else
+				{
+					this.SetCacheOff();
 				}
 				m_lastSearchStrLength = currentNumOfChars;
 

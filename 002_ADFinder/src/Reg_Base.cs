@@ -115,7 +115,7 @@ namespace ADFinder
                 }
                 else
                 {
-                    hTable.Add(hKeyStr, hValInt);
+                    hTable.Add(hKeyStr, hTableFromFile[hKeyStr]);
                 }
             }
         }
@@ -141,7 +141,7 @@ namespace ADFinder
                 }
                 else
                 {
-                    hTable.Add(hKeyStr, hValStr);
+                    hTable.Add(hKeyStr, hTableFromFile[hKeyStr]);
                 }
             }
         }

@@ -14,7 +14,9 @@ namespace ADFinder.Tests
         {
             using (DirectoryStandIn directory = new DirectoryStandIn(Path.Combine(TestEnv.BaseDir, "Data", "directory.ldif")))
             {
-                TestEnv.FreshAppReg("\"AD_DOMAIN01\"=\"" + directory.Domain + "\"");
+                TestEnv.FreshAppReg("\"AD_DOMAIN01\"=\"" + directory.Domain + "\"",
+                    "\"REG_EXP_VARS_SOURCE\"=\"1\"",
+                    "\"RULE01\"=\"if((<manager>.Equals(Madonna))){<department>=Music}\"");
                 TestEnv.FillForeground(TestEnv.SamplePeople());
 
                 List<MsgType> seen = ExcelSyncTests.RunSync();
@@ -27,6 +29,8 @@ namespace ADFinder.Tests
                 Assert.Single(sarah);
                 Assert.Equal("+1 555 0101", sarah[0]["Phone"]);
                 Assert.Equal("Sarah Connor", sarah[0]["CoreID"]);
+                // Rules see the manager by name, a one-word name as it is.
+                Assert.Equal("Music", sarah[0]["Department"]);
                 // The middle name is taken from the first name; the contact is a row too.
                 Assert.Equal("Lee", searcher.FindUser("marie")[0]["LastName"]);
                 Assert.Single(searcher.FindUser("olivia"));

@@ -68,6 +68,50 @@ namespace ADFinder.Tests
         }
 
         [Fact]
+        public void AValueTheDirectoryRefusesIsReportedAndTheOtherFieldsAreWritten()
+        {
+            using (DirectoryStandIn directory = StartDirectory(Environment.UserName))
+            {
+                frmMain form = null;
+                try
+                {
+                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
+                    DataGridView grid = (DataGridView)TestEnv.GetField(dlg, "gridDetails");
+                    // mail takes ASCII only; title comes after it.
+                    grid.Rows.Cast<DataGridViewRow>().Single(r => "mail".Equals(r.Cells[0].Value)).Cells[1].Value = "p\u00e4t@corp.example";
+                    grid.Rows.Cast<DataGridViewRow>().Single(r => "title".Equals(r.Cells[0].Value)).Cells[1].Value = "Engineer";
+                    bool reported = false;
+                    Timer closer = new Timer { Interval = 100 };
+                    closer.Tick += delegate
+                    {
+                        Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm");
+                        if (box != null)
+                        {
+                            closer.Stop();
+                            reported = true;
+                            box.Close();
+                        }
+                    };
+                    closer.Start();
+                    ((Button)TestEnv.GetField(dlg, "btnOK")).PerformClick();
+                    closer.Dispose();
+
+                    Assert.True(reported);
+                    Assert.False(dlg.IsDisposed);
+                    string entry = directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example (sAMAccountName=" + Environment.UserName + ") mail title");
+                    Assert.Contains("mail: pat@corp.example", entry);
+                    Assert.Contains("title: Engineer", entry);
+                    dlg.Close();
+                }
+                finally
+                {
+                    if (form != null)
+                        MainWindowTests.Close(form);
+                }
+            }
+        }
+
+        [Fact]
         public void AUserNotInTheDirectoryFindsNoEntryAndWritesNothing()
         {
             using (DirectoryStandIn directory = StartDirectory("not-" + Environment.UserName))
@@ -77,6 +121,7 @@ namespace ADFinder.Tests
                 try
                 {
                     PersonalDetailsForm dlg = OpenDetails(directory, out form);
+                    // Nor is another person whose name holds the sign-in name taken for the user.
                     Assert.Equal(0, ((DataGridView)TestEnv.GetField(dlg, "gridDetails")).Rows.Count);
                     Assert.False(((Button)TestEnv.GetField(dlg, "btnOK")).Enabled);
                     Assert.Equal("", AppReg.Instance.AD_UserName_CN);

@@ -24,6 +24,8 @@ namespace ADFinder.Tests
             LocalDbsSearcher searcher = NewSearcher(ramCached, 0);
 
             Assert.Equal(2, searcher.FindUser("lee").Count);
+            // A new string that does not extend the last one is searched afresh.
+            Assert.Equal("David", searcher.FindUser("stone")[0]["FirstName"]);
             DataView both = searcher.FindUser("lee bru");
             Assert.Single(both);
             Assert.Equal("Bruno", both[0]["FirstName"]);
@@ -82,17 +84,19 @@ namespace ADFinder.Tests
             LocalDbsSearcher searcher = NewSearcher(1, 0);
             TestEnv.FillForeground(TestEnv.People(
                 new[] { "Bruno", "Lee", "", "", "bruno.lee@corp.example", "Finance, Audit", "blee" },
-                new[] { "Ann", "Lee", "", "", "ann@corp.example", "IT", "alee" }));
+                new[] { "Ann", "Lee", "", "", "ann@corp.example", "IT\nSupport", "alee" }));
             searcher.FindUser("lee");
             string file = Path.Combine(TestEnv.BaseDir, "export.csv");
 
             new RemoteExcel(null).ExportTableToFile_CVS(searcher.LastSearchTable, file);
 
             string[] lines = File.ReadAllLines(file);
-            Assert.Equal(3, lines.Length);
+            // The quoted line break of "IT\nSupport" is the one line more.
+            Assert.Equal(4, lines.Length);
             Assert.Contains("First Name", lines[0]);
             Assert.Contains("Last Name", lines[0]);
             Assert.Contains("bruno.lee@corp.example,,\"Finance, Audit\",", File.ReadAllText(file));
+            Assert.Contains("ann@corp.example,,\"IT\nSupport\",", File.ReadAllText(file));
             searcher.Close();
         }
     }

@@ -1,4 +1,7 @@
+using System;
 using System.IO;
+using System.Linq;
+using System.Threading;
 using Microsoft.Win32;
 using Xunit;
 
@@ -20,6 +23,65 @@ namespace ADFinder.Tests
             AppReg next = TestEnv.ReloadAppReg();
             Assert.False(next.IsFirstInstallation);
             Assert.Equal(7000, next.HideFormFadingTimeout);
+        }
+
+        /// <summary>A log file as AppLogger names it: the base directory and the names joined as they are.</summary>
+        private static string LogFile(int number)
+        {
+            return TestEnv.BaseDir + "LogFiles\\" + Environment.UserName + "\\CdLogFile" + number + ".txt";
+        }
+
+        [Fact]
+        public void TheLoggerStartsWhenItsFileCannotBeCreated()
+        {
+            AppLogger.Close();
+            if (File.Exists(LogFile(1)))
+                File.Move(LogFile(1), LogFile(1) + ".kept");
+            Directory.CreateDirectory(LogFile(1));
+            try
+            {
+                typeof(AppLogger).TypeInitializer.Invoke(null, null);
+                AppLogger.LogMsgErr0("written nowhere");
+            }
+            finally
+            {
+                AppLogger.Close();
+                Directory.Delete(LogFile(1));
+                if (File.Exists(LogFile(1) + ".kept"))
+                    File.Move(LogFile(1) + ".kept", LogFile(1));
+                typeof(AppLogger).TypeInitializer.Invoke(null, null);
+            }
+        }
+
+        [Fact]
+        public void LinesLoggedFromSeveralThreadsAtOnceStayWhole()
+        {
+            string tag = "threads-" + Guid.NewGuid().ToString("N");
+            Exception failure = null;
+            Thread[] threads = Enumerable.Range(0, 8).Select(t => new Thread(() =>
+            {
+                try
+                {
+                    for (int i = 0; i < 1000; i++)
+                        AppLogger.LogMsgInfo0(tag + " " + t + " " + i + " end");
+                }
+                catch (Exception ex)
+                {
+                    failure = ex;
+                }
+            })).ToArray();
+            foreach (Thread thread in threads)
+                thread.Start();
+            foreach (Thread thread in threads)
+                thread.Join();
+            AppLogger.Close();
+            string[] lines = Enumerable.Range(1, 4).Where(n => File.Exists(LogFile(n)))
+                .SelectMany(n => File.ReadAllLines(LogFile(n))).Where(l => l.Contains(tag)).ToArray();
+            typeof(AppLogger).TypeInitializer.Invoke(null, null);
+
+            Assert.Null(failure);
+            Assert.Equal(8000, lines.Length);
+            Assert.All(lines, l => Assert.EndsWith(" end", l));
         }
 
         [Fact]

@@ -158,7 +158,7 @@ namespace ADFinder.ADServices
 		/// <summary>
 		/// Tries up to three searches in order: the cn cached in AppReg, then the Windows login
 		/// name as samaccountname, then a wildcard cn match. It returns the last result found, or
-		/// null.
+		/// null; a wildcard match is kept only when its samaccountname is the login name.
 		/// </summary>
 		public static SearchResult GetCurrentUser(string adPath, DictionaryStringList PropertiesList, bool bPasswordRequired)
 		{
@@ -205,6 +205,11 @@ namespace ADFinder.ADServices
 							break;
 					}
 					findUser = GetUser(adPath, sysFilter, PropertiesList, bPasswordRequired);
+					// A wildcard match whose samaccountname is not the login name is another
+					// person's entry: it is neither returned nor cached.
+					if (findUser != null && eSearchState == TypeSearchState.ByWildCard_CN &&
+						!(findUser.Properties.Contains("samaccountname") && loginCoreId.Equals(findUser.Properties["samaccountname"][0].ToString())))
+						findUser = null;
 					if (findUser != null)
 					{
 						// A samaccountname equal to the login name ends the search.
@@ -216,8 +221,8 @@ namespace ADFinder.ADServices
 								eSearchState = TypeSearchState.Ouit;
 							}
 						}
-						// Any result carrying a cn also ends the search and caches that cn, even
-						// when samaccountname did not match.
+						// Any other result carrying a cn also ends the search and caches that cn,
+						// even when samaccountname did not match.
 						if (findUser.Properties.Contains("cn") && findUser.Properties["cn"][0] != null)
 						{
 							m_AD_UserName_CN = findUser.Properties["cn"][0].ToString();
@@ -247,8 +252,7 @@ namespace ADFinder.ADServices
 		
 		/// <summary>
 		/// Writes each value with its own commit, so one failure does not block the rest. An empty
-		/// string is stored as a single space. Failures are reported only for fields the caller
-		/// asked to clear; failed writes of real values are ignored.
+		/// string is stored as a single space. Every field that could not be written is reported.
 		/// </summary>
 		public static bool SetUserInfo(SearchResult sr, DictionaryStringList propertiesList)
 		{
@@ -266,20 +270,19 @@ namespace ADFinder.ADServices
 						val = " ";
 					}
 					
-					bool FieldIsNotSet = val.Equals(" ");
-					
 					try{
 						de.Properties[key].Value = val;
 						de.CommitChanges();
 					}
 					catch(Exception ex){
-						if (FieldIsNotSet){ // attribute asking to clear was not cleared.
-							szErrorMessage = ex.Message;
-							// This records the value the cached entry now holds for the field that
-							// could not be cleared.
-							unChgedPropertyList.Add(key, de.Properties[key].Value.ToString());
-							bUpdated = false;
-						}
+						// Every field that could not be written or cleared is reported.
+						szErrorMessage = ex.Message;
+						// This records the value the field was to take.
+						unChgedPropertyList.Add(key, de.Properties[key].Value.ToString());
+						bUpdated = false;
+						// The rejected change is dropped from the entry, so it is not sent again
+						// with the next field.
+						de.RefreshCache();
 					}
 				}
 			}

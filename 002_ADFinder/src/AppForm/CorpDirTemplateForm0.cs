@@ -163,9 +163,9 @@ namespace ADFinder.AppForm
         }
 
         /// <summary>
-        /// A null text hides the label and a null link disables it; the URL is copied out and the
-        /// double-click handler attached only when a link is given. Each call with a link attaches
-        /// the handler once more.
+        /// A null text hides the label and a null link disables it; the URL is copied out, kept for
+        /// the double-click, and the handler attached only when a link is given. Each call with a
+        /// link attaches the handler once more.
         /// </summary>
         protected void UpdateLinkLabelByRegistry(LinkLabel GUI_linkLableControl, string szlabelText, string szlabelLink, ref string szLinkUrl)
         {
@@ -176,7 +176,7 @@ namespace ADFinder.AppForm
             {
                 GUI_linkLableControl.LinkBehavior = LinkBehavior.AlwaysUnderline;
                 GUI_linkLableControl.MouseDoubleClick += about_LinkClicked;
-                szLinkUrl = szlabelLink;
+                szLinkUrl = m_AboutCorpDirLabelLink = szlabelLink;
             }
         }
 

@@ -135,7 +135,7 @@ namespace ADFinder.AppForm
         {
             GUI_linkLableControl.Text = szlabelText;
             // A null text hides the label. A null link leaves it disabled and leaves szLinkUrl
-            // unchanged.
+            // and the link the double-click opens unchanged.
             GUI_linkLableControl.Visible = (null != szlabelText);
 
             GUI_linkLableControl.Enabled = (null != szlabelLink);
@@ -144,7 +144,7 @@ namespace ADFinder.AppForm
                 GUI_linkLableControl.LinkBehavior = LinkBehavior.AlwaysUnderline;
                 // The link opens on a double-click, not on a single click.
                 GUI_linkLableControl.MouseDoubleClick += new MouseEventHandler(about_LinkClicked);
-                szLinkUrl = szlabelLink;
+                szLinkUrl = m_AboutCorpDirLabelLink = szlabelLink;
             }
         }
  

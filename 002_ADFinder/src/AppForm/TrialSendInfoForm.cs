@@ -350,7 +350,12 @@ namespace ADFinder.AppForm
             if (browserDocDialogType == BrowserDocDialogType.Show)
                 viewerForm.Show();
             else
-                viewerForm.ShowDialog();
+            {
+                // The closing handler clears viewerForm, so the shown form is kept to release it.
+                Form modalForm = viewerForm;
+                modalForm.ShowDialog();
+                modalForm.Dispose();
+            }
         }
 
         /// <summary>
@@ -361,7 +366,10 @@ namespace ADFinder.AppForm
         {
             viewerForm.Closing -= new CancelEventHandler(webBrwoserForm_Closing);
 
-            foreach (Control c in viewerForm.Controls)
+            // A copy is walked: disposing a control removes it from the form's collection.
+            Control[] controls = new Control[viewerForm.Controls.Count];
+            viewerForm.Controls.CopyTo(controls, 0);
+            foreach (Control c in controls)
             {
                 c.Dispose();
                 viewerForm.Controls.Remove(c);

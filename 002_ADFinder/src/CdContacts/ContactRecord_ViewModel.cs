@@ -101,29 +101,29 @@ namespace CdContacts
 			if ( cRecord != null )
 			{
 				m_thisView.PersonPicture(cRecord.m_PictureUrl,cRecord.m_NoPictureUrl);
-				// Each field has its own catch, so a failing lookup leaves only that field
-				// unchanged and the rest still fill. A name failure also skips the title.
+				// Each field has its own catch, so a failing lookup empties only that field and the
+				// rest still fill; no field keeps the previous contact's value.
 				try
 				{
 					m_thisView.txtFullName = cRecord.m_recordColNameValsList["First Name"]+" "+cRecord.m_recordColNameValsList["Last Name"];
 					m_thisView.Text     = " "+m_thisView.txtFullName;
 				}
-				catch {}
+				catch { m_thisView.txtFullName = string.Empty; m_thisView.Text = string.Empty; }
 				try
 				{
 					m_thisView.txtPhone = cRecord.m_recordColNameValsList["Phone"];
 				}
-				catch {}
+				catch { m_thisView.txtPhone = string.Empty; }
 				try
 				{
 					m_thisView.txtMobile = cRecord.m_recordColNameValsList["Mobile"];
 				}
-				catch {}
+				catch { m_thisView.txtMobile = string.Empty; }
 				try
 				{
 					m_thisView.txtEmail = cRecord.m_recordColNameValsList["Email"];
 				}
-				catch {}
+				catch { m_thisView.txtEmail = string.Empty; }
                 m_thisView.PersonData(cRecord);
 				// Repaints once, after all fields are set.
 				m_thisView.Refresh();

@@ -133,7 +133,7 @@ namespace ADFinder.CustomControls
 			lbl_BackgroundMsgText.Height = Height;
 			// The message label covers the box only when editing is disabled.
 			lbl_BackgroundMsgText.Visible  = !bEnableEdit;
-			ReadOnly = false;
+			ReadOnly = !bEnableEdit;
 			
 			lbl_BackgroundMsgText.Text = text;
 			if (bEnableEdit)

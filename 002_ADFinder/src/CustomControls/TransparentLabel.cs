@@ -154,7 +154,8 @@ namespace ADFinder.CustomControls
                 if (this.BackgroundImage == null)
                 {
                     // This draws only the outline of the clip rectangle in BackColor, not a fill.
-                    e.Graphics.DrawRectangle(new Pen(this.BackColor), e.ClipRectangle);
+                    using (Pen pen = new Pen(this.BackColor))
+                        e.Graphics.DrawRectangle(pen, e.ClipRectangle);
                 }
                 else
                 {

@@ -18,7 +18,8 @@ namespace ADFinder.DBS
         }
         /// <summary>
         /// Writes each row as comma-joined values, each followed by a trailing comma. A null or
-        /// empty table returns before any file is created or overwritten.
+        /// empty table returns before any file is created or overwritten; a failed write is
+        /// logged and thrown on to the caller.
         /// </summary>
         public void ExportTableToFile_CVS(DataTable dt, string szFilePathName, string[] szColumnsNames)
         {
@@ -32,9 +33,10 @@ namespace ADFinder.DBS
             try
             {
                 sw = File.CreateText(szFilePathName);
-                // A header line is written only when szColumnsNames is null; names passed in are
-                // never written.
-                if (szColumnsNames == null)
+                // The header is the names passed in, or the table's column names when none are.
+                if (szColumnsNames != null)
+                    sw.WriteLine(String.Join(",", szColumnsNames) + ",");
+                else
                 {
                     string szHeader = string.Empty;
                     for (int i = 0; i < dt.Columns.Count; i++)
@@ -50,8 +52,12 @@ namespace ADFinder.DBS
                     szRow = String.Empty;
                     foreach (Object val in row.ItemArray)
                     {
-                        // DBNull values come out as empty fields.
-                        szRow += val.ToString() + ",";
+                        // DBNull values come out as empty fields. A value holding a comma, a quote
+                        // or a line break is quoted, so that it stays one field.
+                        string szValue = val.ToString();
+                        if (szValue.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) >= 0)
+                            szValue = "\"" + szValue.Replace("\"", "\"\"") + "\"";
+                        szRow += szValue + ",";
                         iRow++;
                     }
                     sw.WriteLine(szRow);
@@ -59,10 +65,10 @@ namespace ADFinder.DBS
             }
             catch (Exception e)
             {
-                // Failures are logged, not thrown, so the caller cannot tell the export failed and
-                // a partial file may remain.
+                // A partial file may remain; the caller learns of the failure.
                 string szErr = " Failed to Export File1:\n\r" + szFilePathName + "\n\rException: \n\r" + e.Message.ToString() + "\n\r szRow:" + szRow;
                 AppLogger.LogMsgInfo1(szErr);
+                throw;
             }
             finally
             {

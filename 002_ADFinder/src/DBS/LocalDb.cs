@@ -161,10 +161,9 @@ namespace ADFinder.DBS
 		}
 
 		/// <summary>
-		/// Commit failures are swallowed; the caller gets no signal that the transaction did not
-		/// commit.
+		/// Returns false when the commit fails; the failure is logged.
 		/// </summary>
-		public void TransCommit()
+		public bool TransCommit()
 		{
 			if
 			(	
@@ -177,11 +176,13 @@ namespace ADFinder.DBS
 				{
 					m_trans.Commit();
 				}
-				catch
+				catch (Exception ex)
 				{
+					AppLogger.LogMsgErr1("LocalDb.cs: Failed to Commit Transaction\r\n" + ex.ToString());
+					return false;
 				}
 			}
-
+			return true;
 		}
 
 

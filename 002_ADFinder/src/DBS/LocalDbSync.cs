@@ -202,7 +202,7 @@ namespace ADFinder.DBS
         private bool ProcessRow(ref DataTable dt, int r, RemoteDbConfig.TblColumnsConfig.TblColInfoItem[] colInfoList, RegExpVarsSource regExpSource)
         {
             // Keeps every row when no rule processing is required. Any exception while applying
-            // rules drops the row instead of stopping the sync.
+            // rules drops the row, logged, instead of stopping the sync.
             bool bRetVal = true;
 
             if (AppRegExpression.IsRegExpProcessRequired)
@@ -245,9 +245,10 @@ namespace ADFinder.DBS
                         dt.Rows[r].AcceptChanges();
                     }
                 }
-                catch
+                catch (Exception ex)
                 {
                     bRetVal = false;
+                    AppLogger.LogMsgErr0("LocalDbSync.cs: ProcessRow() row " + r + " left out: " + ex.Message);
                 }
             }
             return bRetVal;

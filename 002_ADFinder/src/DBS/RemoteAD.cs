@@ -279,6 +279,7 @@ namespace ADFinder.DBS
                 AppLogger.LogMsgInfo3("RemoteDb.cs: GetDefaultDomainName: Request");
                 System.DirectoryServices.DirectoryEntry root = new System.DirectoryServices.DirectoryEntry("LDAP://rootDSE"); //Don´t use domain user and password
                 szDomainName = root.Properties["defaultNamingContext"].Value.ToString();
+                root.Dispose();
                 if (szDomainName.Trim() == String.Empty)
                 {
                     AppLogger.LogMsgInfo3("RemoteDb.cs: GetDefaultDomainName: Failed");

@@ -298,14 +298,15 @@ namespace ADFinder.DBS
 
                         // Split the format string into 
                         string[] split = { "CN=", " ", "," };
-                        // With "CN=First Last,OU=Staff", the split gives {"First", "Last",
-                        // "OU=Staff"}, and the stored value becomes "First Last".
-                        string[] result = szVal.Trim().Split(split, StringSplitOptions.RemoveEmptyEntries);
+                        // Only the CN part is split: with "CN=First Last,OU=Staff" the split
+                        // gives {"First", "Last"}, and the stored value becomes "First Last"; a
+                        // one-word name stays one word.
+                        string[] result = szVal.Trim().Split(',')[0].Split(split, StringSplitOptions.RemoveEmptyEntries);
                         if (result.Length < 1)
                             break;
 
                         // Concatenate the first and last name to make it simple for end user
-                        oVal = result[0] + " " + result[1];
+                        oVal = result.Length > 1 ? result[0] + " " + result[1] : result[0];
                         szVal = oVal.ToString();
 
                         AppLogger.LogMsgInfo5("RemoteDb.cs: ProcessRowRecord: AD row: " + szRow);

@@ -120,11 +120,12 @@ namespace ADFinder.DBS
                         case "manager":     //userAttribute.adDbsColName: "manager"
                             if (objNewValue.ToString().Length > 0)
                             {
-                                // Splits a distinguished name on "CN=", spaces and commas and
-                                // keeps the first one or two pieces, so "CN=John
-                                // Smith,OU=Sales,DC=corp" becomes "John Smith".
+                                // Splits the CN part of a distinguished name on "CN=" and spaces
+                                // and keeps the first one or two pieces, so "CN=John
+                                // Smith,OU=Sales,DC=corp" becomes "John Smith" and
+                                // "CN=Madonna,OU=Sales" "Madonna".
                                 string[] separator = { "CN=", " ", "," };
-                                String[] results = objNewValue.ToString().Trim().Split(separator, StringSplitOptions.RemoveEmptyEntries);
+                                String[] results = objNewValue.ToString().Trim().Split(',')[0].Split(separator, StringSplitOptions.RemoveEmptyEntries);
                                 if (results.Length > 0)
                                 {
                                     if (results.Length == 1)

@@ -409,13 +409,13 @@ namespace ADFinder.DBS
                     case ".csv":
                         break;
                     case ".xlsx":
-                        szConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;" + "Data Source=" + filePathName + ";Extended Properties=\"Excel 12.0 Xml;IMEXT=1;HDR=YES\"";
+                        szConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;" + "Data Source=" + filePathName + ";Extended Properties=\"Excel 12.0 Xml;IMEX=1;HDR=YES\"";
                         // The .xlsx path uses the ACE key. Every other extension, .xls included,
                         // uses the Jet key.
                         regPath ="HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Office\\12.0\\Access Connectivity Engine\\Engines\\Excel";
                         break;
                     default:
-                        szConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;" + "Data Source=" + filePathName + ";Extended Properties=\"Excel 8.0;IMEXT=1;HDR=Yes;TypeGuessRows=0;ImportMixedTypes=Text\"";
+                        szConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;" + "Data Source=" + filePathName + ";Extended Properties=\"Excel 8.0;IMEX=1;HDR=Yes;TypeGuessRows=0;ImportMixedTypes=Text\"";
                         regPath = "HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Jet\\4.0\\Engines\\Excel";    // http://www.connectionstrings.com/excel
                         break;
                 }
@@ -695,9 +695,10 @@ namespace ADFinder.DBS
                     szRow = String.Empty;
                     foreach (var value in row.ItemArray)
                     {
-                        // A value holding a comma or a quote is quoted, so that it stays one field.
+                        // A value holding a comma, a quote or a line break is quoted, so that it
+                        // stays one field.
                         string szValue = value.ToString();
-                        if (szValue.IndexOfAny(new char[] { ',', '"' }) >= 0)
+                        if (szValue.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) >= 0)
                             szValue = "\"" + szValue.Replace("\"", "\"\"") + "\"";
                         szRow = szRow + szValue + ",";
                         ccnt++;

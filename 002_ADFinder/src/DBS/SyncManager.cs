@@ -414,10 +414,10 @@ namespace ADFinder.DBS
                     // A ManualResetEvent stays signaled until it is reset. Without this Reset,
                     // every later WaitOne would return at once and the loop would spin.
                     m_SyncThreadCmdEvent.Reset();               // Wait for event again
-                    if (bIsTimeout)
+                    if (bIsTimeout && m_eThreadCommand != eTheardCmd.Abort)
                     {
-                        // A timeout replaces whatever command was stored last, including None or
-                        // Retry.
+                        // A timeout replaces whatever command was stored last, None or Retry, but
+                        // not an Abort stored meanwhile.
                         m_eThreadCommand = eTheardCmd.StartSync;
                     }
 
@@ -734,8 +734,8 @@ namespace ADFinder.DBS
                             }
 
                             AppLogger.LogMsgInfo3("SyncDbs seq #2.11");
-                            // When PutRows returns false, the batch is not counted and reading
-                            // continues with the next batch.
+                            // When PutRows returns false, the batch is lost, so the sync fails as
+                            // for a null table.
                             if (localDBSync.PutRows(dt))            // Write result into local db
                             {
                                 // Nortify after first sync operation, so base ADOConnectionString can be updated
@@ -775,7 +775,11 @@ namespace ADFinder.DBS
                                             );
                                     }
 
-                                    localDBSync.TransCommit();				//  write to local db
+                                    if (localDBSync.TransCommit() == false)	//  write to local db
+                                    {
+                                        bSyncOK = false;
+                                        break;
+                                    }
                                     AppLogger.LogMsgInfo3("SyncDbs seq #2.14");
                                     localDBSync.TransBegin();
                                     AppLogger.LogMsgInfo3("SyncDbs seq #2.15");
@@ -783,8 +787,17 @@ namespace ADFinder.DBS
                                 }
 
                             }
+                            else
+                            {
+                                bSyncOK = false;
+                                break;
+                            }
                             AppLogger.LogMsgInfo3("SyncDbs seq #2.16");
                         }  // while
+                        // A source that failed part way fails the whole sync; a later source
+                        // must not mark it good again.
+                        if (bSyncOK == false)
+                            break;
                     } // rdb.Open)==true
                     AppLogger.LogMsgInfo3("SyncDbs seq #2.17");
                     rdb.Dispose(true);
@@ -802,6 +815,9 @@ namespace ADFinder.DBS
                         "Sync Process: Error: SyncManager: Sync operation per" +
                         rdb.GetType().Name + "Failed.\r\n" + exception.ToString()
                         );
+                    // Rows written before the failure make an incomplete copy: it is rolled back.
+                    bSyncOK = false;
+                    break;
                 }
             }  // foreach
 
@@ -812,14 +828,14 @@ namespace ADFinder.DBS
             {
                 AppLogger.LogMsgInfo3("SyncDbs seq #2.19");
                 // commit and write DB parameters 
-                localDBSync.TransCommit();                // Finalize local db
+                bool bCommitted = localDBSync.TransCommit();                // Finalize local db
                 AppLogger.LogMsgInfo3("SyncDbs seq #2.20");
                 // Becomes the progress bar scale for the next sync.
                 _AppReg.DbsAD_RemoteDbTotalRows = totalRowsCount;
                 LocalDbServices locDbs = new LocalDbServices(localDBSync.m_szLocalDbsName);
 
                 AppLogger.LogMsgInfo3("SyncDbs seq #2.21");
-                bSyncOK = locDbs.SetDbsSyncCompletionInfo(totalRowsCount);
+                bSyncOK = bCommitted && locDbs.SetDbsSyncCompletionInfo(totalRowsCount);
 
                 AppLogger.LogMsgInfo3("SyncDbs seq #2.22 Success: records: " + totalRowsCount );
             }

@@ -46,7 +46,11 @@ namespace ExControls
 			// cut off or leave square corners at another.
 			Rectangle rect =  new Rectangle(0, 0, this.Width, this.Height);
 			System.Drawing.Drawing2D.GraphicsPath path = Helper.GetRoundRectPath(rect, m_radius);
+			Region oldRegion = this.Region;
 			this.Region = new Region(path);
+			path.Dispose();
+			if (oldRegion != null)
+				oldRegion.Dispose();
 		}
 
 		/// <summary> 

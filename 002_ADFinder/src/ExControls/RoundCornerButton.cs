@@ -49,7 +49,7 @@ namespace ExControls
 			this.button1.TabIndex = 0;
 			this.button1.Text = "button1";
 			this.button1.UseVisualStyleBackColor = true;
-			this.button1.Resize += new System.EventHandler(this.RoundRectButton_Resize);
+			this.Resize += new System.EventHandler(this.RoundRectButton_Resize);
 			// 
 			// RoundRectButton
 			// 

@@ -455,7 +455,11 @@ namespace ExControls
         {
             RectangleF bounds = new Rectangle(0, 0, this.Width, this.Height);
             GraphicsPath path = Helper.GetRoundRectPath(bounds, this.m_radiusSetting);
+            Region oldRegion = this.Region;
             this.Region = new Region(path);
+            path.Dispose();
+            if (oldRegion != null)
+                oldRegion.Dispose();
         }
 
         protected void SuspendLayoutSubControls(Control control)

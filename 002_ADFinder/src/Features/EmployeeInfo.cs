@@ -407,15 +407,18 @@ namespace ADFinder.Features
 
                 Size destinationSize = GenerateImageDimensions(img.Width, img.Height, pb.Width, pb.Height);
 
-                // The scaled bitmap replaces the loaded image and is centered in the box.
-                Bitmap resizedImage = new Bitmap(img,
-                                                   destinationSize.Width, destinationSize.Height);
-                Graphics newGraph = Graphics.FromImage(img);
+                // The scaled bitmap, drawn with high-quality interpolation, replaces the loaded
+                // image, which is released, and is centered in the box.
+                Bitmap resizedImage = new Bitmap(destinationSize.Width, destinationSize.Height);
+                Graphics newGraph = Graphics.FromImage(resizedImage);
                 newGraph.InterpolationMode = InterpolationMode.HighQualityBicubic;
+                newGraph.DrawImage(img, 0, 0, destinationSize.Width, destinationSize.Height);
+                newGraph.Dispose();
 
                 pb.Image = null;
                 pb.SizeMode = PictureBoxSizeMode.CenterImage;
                 pb.Image = resizedImage;
+                img.Dispose();
             }
             catch {
             }

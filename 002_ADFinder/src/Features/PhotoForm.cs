@@ -44,6 +44,8 @@ namespace ADFinder.Features
             {
                 components.Dispose();
             }
+            if (disposing)
+                timer1.Dispose();
             base.Dispose( disposing );
         }
 

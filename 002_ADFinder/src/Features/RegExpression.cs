@@ -592,10 +592,10 @@ namespace ADFinder.Features
                 {
                     switch (appendOption)
                     {
-                        // As written, the start option puts the added text after the subject and
-                        // the end option puts it before. Middle gives null.
-                        case RegExp_AppendOptions.start: newStr = subject + strToAppend; break;
-                        case RegExp_AppendOptions.end: newStr = strToAppend + subject; break;
+                        // The start option puts the added text before the subject and the end
+                        // option after it. Middle gives null.
+                        case RegExp_AppendOptions.start: newStr = strToAppend + subject; break;
+                        case RegExp_AppendOptions.end: newStr = subject + strToAppend; break;
                     }
                 }
             }

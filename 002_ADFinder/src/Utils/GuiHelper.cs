@@ -282,7 +282,7 @@ namespace ADFinder.Utils
         {
             try
             {
-                RegistryKey key = Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\DWM");
+                using (RegistryKey key = Registry.CurrentUser.OpenSubKey("Software\\Microsoft\\Windows\\DWM"))
                 if (key != null)
                 {
                     object o = key.GetValue("UseDpiScaling");

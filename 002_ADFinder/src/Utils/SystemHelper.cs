@@ -78,7 +78,9 @@ namespace ADFinder.Utils
                         {
                             // If a subkey cannot be opened, the exception is swallowed and null is
                             // returned, dropping entries already read.
-                            int sp = Convert.ToInt32(ndpKey.OpenSubKey(versionKeyName).GetValue("SP", 0));
+                            int sp;
+                            using (RegistryKey versionKey = ndpKey.OpenSubKey(versionKeyName))
+                                sp = Convert.ToInt32(versionKey.GetValue("SP", 0));
                             result[i++] = "[" + versionKeyName + "][SP" + sp + "]";
                         }
                     }
