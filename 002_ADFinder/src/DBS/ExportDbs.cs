@@ -52,12 +52,7 @@ namespace ADFinder.DBS
                     szRow = String.Empty;
                     foreach (Object val in row.ItemArray)
                     {
-                        // DBNull values come out as empty fields. A value holding a comma, a quote
-                        // or a line break is quoted, so that it stays one field.
-                        string szValue = val.ToString();
-                        if (szValue.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) >= 0)
-                            szValue = "\"" + szValue.Replace("\"", "\"\"") + "\"";
-                        szRow += szValue + ",";
+                        szRow += DbsHelper.CsvField(val) + ",";
                         iRow++;
                     }
                     sw.WriteLine(szRow);

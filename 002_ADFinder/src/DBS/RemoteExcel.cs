@@ -695,12 +695,7 @@ namespace ADFinder.DBS
                     szRow = String.Empty;
                     foreach (var value in row.ItemArray)
                     {
-                        // A value holding a comma, a quote or a line break is quoted, so that it
-                        // stays one field.
-                        string szValue = value.ToString();
-                        if (szValue.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) >= 0)
-                            szValue = "\"" + szValue.Replace("\"", "\"\"") + "\"";
-                        szRow = szRow + szValue + ",";
+                        szRow = szRow + DbsHelper.CsvField(value) + ",";
                         ccnt++;
                     }
                     sw.WriteLine(szRow);
