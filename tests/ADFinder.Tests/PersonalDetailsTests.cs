@@ -24,31 +24,44 @@ namespace ADFinder.Tests
             }
         }
 
-        /// <summary>A main window over the stand-in, and the dialog opened from its menu.</summary>
-        private static PersonalDetailsForm OpenDetails(DirectoryStandIn directory, out frmMain form)
+        /// <summary>
+        /// A main window over the stand-in and the dialog opened from its menu, handed to body;
+        /// the window is closed afterwards.
+        /// </summary>
+        private static void WithDetails(DirectoryStandIn directory, Action<PersonalDetailsForm> body)
         {
             AppReg reg = TestEnv.FreshAppReg("\"AD_DOMAIN01\"=\"" + directory.Domain + "\"");
             reg.Sys_IsUserFirstSearchDone = true;
-            form = MainWindowTests.OpenMainWindow();
-            ContextMenuStrip menu = (ContextMenuStrip)TestEnv.GetField(form, "m_menu");
-            menu.Items.Cast<ToolStripItem>().Single(i => i.Text == "Personal details").PerformClick();
-            PersonalDetailsForm dlg = Application.OpenForms.OfType<PersonalDetailsForm>().Single();
-            MainWindowTests.PumpUntil(() => false, 200);
-            return dlg;
+            frmMain form = MainWindowTests.OpenMainWindow();
+            try
+            {
+                ContextMenuStrip menu = (ContextMenuStrip)TestEnv.GetField(form, "m_menu");
+                menu.Items.Cast<ToolStripItem>().Single(i => i.Text == "Personal details").PerformClick();
+                PersonalDetailsForm dlg = Application.OpenForms.OfType<PersonalDetailsForm>().Single();
+                MainWindowTests.PumpUntil(() => false, 200);
+                body(dlg);
+            }
+            finally
+            {
+                MainWindowTests.Close(form);
+            }
+        }
+
+        /// <summary>The dialog's row of an attribute.</summary>
+        private static DataGridViewRow Row(PersonalDetailsForm dlg, string attribute)
+        {
+            DataGridView grid = (DataGridView)TestEnv.GetField(dlg, "gridDetails");
+            return grid.Rows.Cast<DataGridViewRow>().Single(r => attribute.Equals(r.Cells[0].Value));
         }
 
         [Fact]
         public void OkWritesAChangedPhoneNumberToTheUsersOwnEntry()
         {
             using (DirectoryStandIn directory = StartDirectory(Environment.UserName))
-            {
-                frmMain form = null;
-                try
+                WithDetails(directory, dlg =>
                 {
-                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
                     Assert.Equal("Pat Example", AppReg.Instance.AD_UserName_CN);
-                    DataGridView grid = (DataGridView)TestEnv.GetField(dlg, "gridDetails");
-                    DataGridViewRow phone = grid.Rows.Cast<DataGridViewRow>().Single(r => "telephoneNumber".Equals(r.Cells[0].Value));
+                    DataGridViewRow phone = Row(dlg, "telephoneNumber");
                     Assert.Equal("+1 555 0100", phone.Cells[1].Value);
 
                     phone.Cells[1].Value = "+1 555 0199";
@@ -58,28 +71,18 @@ namespace ADFinder.Tests
                     string entry = directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example (sAMAccountName=" + Environment.UserName + ") telephoneNumber");
                     Assert.Contains("telephoneNumber: +1 555 0199", entry);
                     Assert.DoesNotContain("+1 555 0100", entry);
-                }
-                finally
-                {
-                    if (form != null)
-                        MainWindowTests.Close(form);
-                }
-            }
+                });
         }
 
         [Fact]
         public void AValueTheDirectoryRefusesIsReportedAndTheOtherFieldsAreWritten()
         {
             using (DirectoryStandIn directory = StartDirectory(Environment.UserName))
-            {
-                frmMain form = null;
-                try
+                WithDetails(directory, dlg =>
                 {
-                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
-                    DataGridView grid = (DataGridView)TestEnv.GetField(dlg, "gridDetails");
                     // mail takes ASCII only; title comes after it.
-                    grid.Rows.Cast<DataGridViewRow>().Single(r => "mail".Equals(r.Cells[0].Value)).Cells[1].Value = "p\u00e4t@corp.example";
-                    grid.Rows.Cast<DataGridViewRow>().Single(r => "title".Equals(r.Cells[0].Value)).Cells[1].Value = "Engineer";
+                    Row(dlg, "mail").Cells[1].Value = "p\u00e4t@corp.example";
+                    Row(dlg, "title").Cells[1].Value = "Engineer";
                     bool reported = false;
                     Timer closer = new Timer { Interval = 100 };
                     closer.Tick += delegate
@@ -102,13 +105,7 @@ namespace ADFinder.Tests
                     Assert.Contains("mail: pat@corp.example", entry);
                     Assert.Contains("title: Engineer", entry);
                     dlg.Close();
-                }
-                finally
-                {
-                    if (form != null)
-                        MainWindowTests.Close(form);
-                }
-            }
+                });
         }
 
         [Fact]
@@ -117,21 +114,14 @@ namespace ADFinder.Tests
             using (DirectoryStandIn directory = StartDirectory("not-" + Environment.UserName))
             {
                 string before = directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example");
-                frmMain form = null;
-                try
+                WithDetails(directory, dlg =>
                 {
-                    PersonalDetailsForm dlg = OpenDetails(directory, out form);
                     // Nor is another person whose name holds the sign-in name taken for the user.
                     Assert.Equal(0, ((DataGridView)TestEnv.GetField(dlg, "gridDetails")).Rows.Count);
                     Assert.False(((Button)TestEnv.GetField(dlg, "btnOK")).Enabled);
                     Assert.Equal("", AppReg.Instance.AD_UserName_CN);
                     dlg.Close();
-                }
-                finally
-                {
-                    if (form != null)
-                        MainWindowTests.Close(form);
-                }
+                });
                 Assert.Equal(before, directory.Ldap("ldapsearch", "-LLL -b dc=corp,dc=example"));
             }
         }
