@@ -66,7 +66,7 @@ Public Class ADCheck
 
             If Result = True Then
                 If _UserCN = String.Empty Then
-                    Throw New ADException("CN not found. can't be ...", -114)
+                    Throw New ADException("CN not found. can't be ...", Constants.ERROR_EMPTY_VALUE)
                 Else
                     _ClassInitialized = True
                 End If
@@ -87,7 +87,7 @@ Public Class ADCheck
 
             If Result = True Then
                 If _UserCN = String.Empty Then
-                    Throw New ADException("CN not found. can't be ...", -114)
+                    Throw New ADException("CN not found. can't be ...", Constants.ERROR_EMPTY_VALUE)
                 Else
                     _ClassInitialized = True
                 End If
@@ -102,7 +102,7 @@ Public Class ADCheck
 
     Public Function GetAttributes(ByVal LoadByAttribyte As String, ByVal ParamArray AttributesArr() As String) As CustCollection
         If _CurrentUser Is Nothing Then
-            Throw New ADException("User is not authenticated. First call IsAuthenticated method.", -112)
+            Throw New ADException("User is not authenticated. First call IsAuthenticated method.", Constants.ERROR_USER_NOT_AUTHENTICATED)
         End If
 
         Dim dSearch As New DirectorySearcher(_CurrentUser)
@@ -149,11 +149,11 @@ Public Class ADCheck
         Dim loginCollection As CustCollection
 
         If LoginName.Trim = String.Empty Then
-            Throw New ADException("Login name can't be empty string.", -114)
+            Throw New ADException("Login name can't be empty string.", Constants.ERROR_EMPTY_VALUE)
         End If
 
         If Password.Trim = String.Empty Then
-            Throw New ADException("Password can't be empty string.", -114)
+            Throw New ADException("Password can't be empty string.", Constants.ERROR_EMPTY_VALUE)
         End If
 
         If CheckIfExist(LoginName, Password, UserDomain, Constants.ADSIAccountSelectFlag.UPN) Then
@@ -204,12 +204,12 @@ Public Class ADCheck
 
         If _LDAPPath.Trim() = String.Empty Then
             'Throw exception - LDAP path is empty
-            Throw New ADException("Initialization LDAP path was not presented.", -114)
+            Throw New ADException("Initialization LDAP path was not presented.", Constants.ERROR_EMPTY_VALUE)
         End If
 
         If username.Trim() = String.Empty Then
             'Throw exception - username is empty
-            Throw New ADException("Username can't be empty.", -114)
+            Throw New ADException("Username can't be empty.", Constants.ERROR_EMPTY_VALUE)
         End If
 
         CurrentUser.Path = _LDAPPath
@@ -255,7 +255,7 @@ Public Class ADCheck
 
     Private Sub IsClassInitialized()
         If Not Me._ClassInitialized Then
-            Throw New ADFinder.Utils.ADException("Class not initialized or user is not authenticated. Call IsAuthenticated method before any class activity.", -112)
+            Throw New ADFinder.Utils.ADException("Class not initialized or user is not authenticated. Call IsAuthenticated method before any class activity.", Constants.ERROR_USER_NOT_AUTHENTICATED)
         End If
     End Sub
 

@@ -45,17 +45,17 @@ Public Class ADNavigator
     ''' </summary>
     Private Sub CheckLoadLDAPLoginProperties(ByVal blnCheckPathOnly As Boolean)
         If _LDAPPath.Trim = String.Empty Then
-            Throw New ADFinder.Utils.ADException("Initialization LDAP path was not presented.", -114, Nothing)
+            Throw New ADFinder.Utils.ADException("Initialization LDAP path was not presented.", Constants.ERROR_EMPTY_VALUE, Nothing)
         End If
 
         If blnCheckPathOnly = False Then
 
             If _LDAPUser.Trim = String.Empty Then
-                Throw New ADFinder.Utils.ADException("Initialization LDAP user was not presented.", -114, Nothing)
+                Throw New ADFinder.Utils.ADException("Initialization LDAP user was not presented.", Constants.ERROR_EMPTY_VALUE, Nothing)
             End If
 
             If _LDAPPassword.Trim = String.Empty Then
-                Throw New ADFinder.Utils.ADException("Initialization LDAP user password was not presented.", -114, Nothing)
+                Throw New ADFinder.Utils.ADException("Initialization LDAP user password was not presented.", Constants.ERROR_EMPTY_VALUE, Nothing)
             End If
         End If
     End Sub
@@ -142,7 +142,7 @@ Public Class ADNavigator
             sr = ds.FindOne
 
             If Not sr Is Nothing Then
-                Throw New ADFinder.Utils.ADException("User " & cn & " already exists.", -117, Nothing)
+                Throw New ADFinder.Utils.ADException("User " & cn & " already exists.", Constants.ERROR_USER_ALREADY_EXISTS, Nothing)
             End If
 
             sr = Nothing
@@ -155,7 +155,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 tmpObject = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException(Location & " not found.", -116, Nothing)
+                Throw New ADFinder.Utils.ADException(Location & " not found.", Constants.ERROR_LOCATION_NOT_FOUND, Nothing)
             End If
 
             Dim blnFoundSAMAccountName As Boolean = False
@@ -250,7 +250,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 tmpObject = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             For intI = Attributes.GetLowerBound(0) To Attributes.GetUpperBound(0)
@@ -308,7 +308,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 tmpObject = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             ' DeleteTree removes the entry together with everything below it, so a filter that
@@ -362,7 +362,7 @@ Public Class ADNavigator
 
                 Return True
             Else
-                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Expression " & filter_expression & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
         Catch ex As Exception
@@ -411,7 +411,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 tmpObject = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("Expression " & object_path & " return no results.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Expression " & object_path & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             For intI = Attributes.GetLowerBound(0) To Attributes.GetUpperBound(0)
@@ -484,7 +484,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 usr = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("User " & user & " not found.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("User " & user & " not found.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             ds.Filter = searchBy & "=" & EscapeLdapFilterValue(group)
@@ -493,7 +493,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 groupEntry = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("Group " & group & " not found.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Group " & group & " not found.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             Dim groupMembers As PropertyValueCollection
@@ -550,7 +550,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 usr = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("User " & user & " not found.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("User " & user & " not found.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             ds.Filter = searchBy & "=" & EscapeLdapFilterValue(group)
@@ -559,7 +559,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 grp = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException("Group " & group & " not found.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Group " & group & " not found.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
             ' Removal matches the user's distinguished name in the group's member attribute
@@ -610,7 +610,7 @@ Public Class ADNavigator
             sr = ds.FindOne
 
             If Not sr Is Nothing Then
-                Throw New ADFinder.Utils.ADException("Object " & object_cn & " already exists.", -117, Nothing)
+                Throw New ADFinder.Utils.ADException("Object " & object_cn & " already exists.", Constants.ERROR_USER_ALREADY_EXISTS, Nothing)
             End If
 
             sr = Nothing
@@ -623,7 +623,7 @@ Public Class ADNavigator
             If Not sr Is Nothing Then
                 tmpObject = sr.GetDirectoryEntry
             Else
-                Throw New ADFinder.Utils.ADException(object_path & " not found.", -116, Nothing)
+                Throw New ADFinder.Utils.ADException(object_path & " not found.", Constants.ERROR_LOCATION_NOT_FOUND, Nothing)
             End If
 
             Dim blnFoundSAMAccountName As Boolean = False
@@ -721,11 +721,11 @@ Public Class ADNavigator
 
                     Return True
                 Else
-                    Throw New ADFinder.Utils.ADException("Expression " & destination_path & " return no results.", -115, Nothing)
+                    Throw New ADFinder.Utils.ADException("Expression " & destination_path & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
                 End If
 
             Else
-                Throw New ADFinder.Utils.ADException("Expression " & object_path & " return no results.", -115, Nothing)
+                Throw New ADFinder.Utils.ADException("Expression " & object_path & " return no results.", Constants.ERROR_USER_NOT_FOUND, Nothing)
             End If
 
         Catch ex As Exception
@@ -768,7 +768,7 @@ Public Class ADNavigator
 
             ' A missing object raises -116 here, where the other filter lookups use -115.
             If sr Is Nothing Then
-                Throw New ADFinder.Utils.ADException("Object " & object_search_criteria & " not found.", -116, Nothing)
+                Throw New ADFinder.Utils.ADException("Object " & object_search_criteria & " not found.", Constants.ERROR_LOCATION_NOT_FOUND, Nothing)
             End If
 
             'This is logical for now. If some types will out of standard it will be needed to update the code
@@ -860,7 +860,7 @@ Public Class ADNavigator
             ' Unlike GetUserXML, a filter with no match raises -115 here instead of returning
             ' Nothing.
             If sresult Is Nothing Then
-                Throw New ADFinder.Utils.ADException("User not found.", -115)
+                Throw New ADFinder.Utils.ADException("User not found.", Constants.ERROR_USER_NOT_FOUND)
             End If
 
             Dim dentry As DirectoryEntry

@@ -103,7 +103,7 @@ Public Class MenuBuilder
         ' menu root.
         Src = oSearcher.FindOne()
         If Src Is Nothing Then
-            Throw New ADException(ApplicationName & " not found.", -116)
+            Throw New ADException(ApplicationName & " not found.", Constants.ERROR_LOCATION_NOT_FOUND)
         End If
 
         oEntry = Src.GetDirectoryEntry
