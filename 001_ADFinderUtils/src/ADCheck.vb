@@ -57,12 +57,10 @@ Public Class ADCheck
 #Region " Public Methods "
 
     Public Function IsAuthenticated(ByVal cert As HttpClientCertificate) As Boolean Implements IADCheck.IsAuthenticated
-        Dim UserName As New Text.StringBuilder(String.Empty)
         Dim Result As Boolean = False
 
         Try
-            UserName.Append(ParseCertificate(cert))
-            Result = CheckIfExist(UserName.ToString)
+            Result = CheckIfExist(ParseCertificate(cert))
 
             If Result = True Then
                 If _UserCN = String.Empty Then
@@ -83,7 +81,7 @@ Public Class ADCheck
         Dim Result As Boolean = False
 
         Try
-            Result = CheckIfExist(username.ToString, password, Domain, select_flag)
+            Result = CheckIfExist(username, password, Domain, select_flag)
 
             If Result = True Then
                 If _UserCN = String.Empty Then
@@ -100,7 +98,7 @@ Public Class ADCheck
         End Try
     End Function
 
-    Public Function GetAttributes(ByVal LoadByAttribyte As String, ByVal ParamArray AttributesArr() As String) As CustCollection
+    Public Function GetAttributes(ByVal LoadByAttribute As String, ByVal ParamArray AttributesArr() As String) As CustCollection
         If _CurrentUser Is Nothing Then
             Throw New ADException("User is not authenticated. First call IsAuthenticated method.", Constants.ERROR_USER_NOT_AUTHENTICATED)
         End If
@@ -113,7 +111,7 @@ Public Class ADCheck
 
         Dim startPoint, endPoint, y As Integer
 
-        dSearch.Filter = (LoadByAttribyte & "=" & CStr(_CurrentUser.Properties(LoadByAttribyte)(0)))
+        dSearch.Filter = (LoadByAttribute & "=" & CStr(_CurrentUser.Properties(LoadByAttribute)(0)))
 
         For y = 0 To AttributesArr.GetUpperBound(0)
             dSearch.PropertiesToLoad.Add(AttributesArr(y))
