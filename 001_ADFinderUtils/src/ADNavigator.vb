@@ -821,11 +821,8 @@ Public Class ADNavigator
         ' binds.
         Dim dsearcher As New DirectorySearcher(tmpObject)
         Dim objcollection As CustCollection
-        Dim auxstringbuffer As New StringBuilder(String.Empty)
-        Dim blnHasValues As Boolean
         Dim i As Int32
         objcollection = New CustCollection
-        blnHasValues = False
 
 
         Try
@@ -872,12 +869,6 @@ Public Class ADNavigator
                 ' the entry lacks, a single object for one value and an object array for
                 ' several; each name is added once.
                 objcollection.Add(PropertiesToLoad(i), dentry.Properties(PropertiesToLoad(i)).Value)
-                blnHasValues = True
-                If blnHasValues = False Then
-                    objcollection.Add(PropertiesToLoad(i), auxstringbuffer.ToString)
-                End If
-                blnHasValues = False
-                auxstringbuffer.Remove(0, auxstringbuffer.Length)
             Next
 
             Return objcollection
