@@ -28,7 +28,7 @@ Public Class ConfigReader
     ''' </summary>
     Shared Sub New()
         Dim cr As New ConfigReader
-        cr.ReadPO(Environment.SystemDirectory & CONFIG_FILE_NAME)
+        cr.ReadConfig(Environment.SystemDirectory & CONFIG_FILE_NAME)
     End Sub
 
     Shared ReadOnly Property ADUsername() As String
@@ -60,7 +60,7 @@ Public Class ConfigReader
 #Region "Private methods"
 
     'Reads the configuration from this file system path.
-    Private Sub ReadPO(ByVal filename As String)
+    Private Sub ReadConfig(ByVal filename As String)
 
         ' Create an XmlSerializer for the ConfigElements type.
         Dim SerClass As New XmlSerializer(GetType(ConfigElements))

@@ -36,7 +36,7 @@ Public Class MenuBuilder
 
         oMenuDS.AcceptChanges()
 
-        MenuDS(ApplicationName)
+        FillMenuDS(ApplicationName)
 
     End Sub
 
@@ -85,7 +85,7 @@ Public Class MenuBuilder
 #Region "Private methods"
 
     'Method to create a Menu dataset
-    Private Sub MenuDS(ByVal ApplicationName As String)
+    Private Sub FillMenuDS(ByVal ApplicationName As String)
         Dim ssLDAP As SearchResultCollection
         Dim Src As SearchResult
         Dim rowMenu As DataRow

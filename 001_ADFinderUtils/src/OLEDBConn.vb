@@ -268,18 +268,18 @@ Public NotInheritable Class OLEDBConn
         Dim oTbl As DataTable = oDs.Tables("UsersTbl")
         oTbl.AcceptChanges()
         Dim dataview As System.Data.DataView = New System.Data.DataView(oTbl)
-        Dim w() As String = memberName.Split(New [Char]() {","c, "="c})
+        Dim dnParts() As String = memberName.Split(New [Char]() {","c, "="c})
 
         ' A group already on the way up from the user closes a membership cycle: it is not read again.
         Dim ancestors() As DataRow = oTbl.Select("id=" & parent_id)
         Do While ancestors.Length > 0
-            If String.Compare(CStr(ancestors(0)("cn")), w(Array.IndexOf(w, "CN") + 1), True) = 0 Then Exit Sub
+            If String.Compare(CStr(ancestors(0)("cn")), dnParts(Array.IndexOf(dnParts, "CN") + 1), True) = 0 Then Exit Sub
             If IsDBNull(ancestors(0)("parent_id")) Then Exit Do
             ancestors = oTbl.Select("id=" & CStr(ancestors(0)("parent_id")))
         Loop
 
         j = dataview.Count()
-        Comm_DirectoryOleDb.CommandText = "SELECT memberOf,cn,ADsPath,info,url FROM '" & _LDAPConnString & "'  WHERE objectClass='group' and (cn='" & Replace(w(Array.IndexOf(w, "CN") + 1), "'", "''") & "')"
+        Comm_DirectoryOleDb.CommandText = "SELECT memberOf,cn,ADsPath,info,url FROM '" & _LDAPConnString & "'  WHERE objectClass='group' and (cn='" & Replace(dnParts(Array.IndexOf(dnParts, "CN") + 1), "'", "''") & "')"
         Adapt_DirectoryOleDb.SelectCommand = Comm_DirectoryOleDb
         Adapt_DirectoryOleDb.Fill(oDs, oTbl.TableName)
         If Not dataview.Count() = j Then

@@ -119,9 +119,9 @@ Public Class Utils
     ''' <returns>Boolean</returns>
     ''' <remarks></remarks>
     Private Function getTaskBarStatusReverse() As Boolean
-        Dim bCheck As Integer = Win32Helper.GetUserDefaultUILanguage
-        Dim SL As Integer = bCheck And &H3FF
-        If SL = &H1 OrElse SL = &HD Then
+        Dim languageId As Integer = Win32Helper.GetUserDefaultUILanguage
+        Dim primaryLanguage As Integer = languageId And &H3FF
+        If primaryLanguage = &H1 OrElse primaryLanguage = &HD Then
             Return True
         Else
             Return False
