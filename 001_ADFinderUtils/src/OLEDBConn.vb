@@ -1,16 +1,8 @@
 Imports System
-Imports System.IO
 Imports System.Data
-Imports System.Net.Sockets
-Imports System.Runtime.InteropServices
-Imports System.Text.RegularExpressions
 Imports System.Data.OleDb
 Imports System.DirectoryServices
 Imports ADODB
-Imports System.IO.Directory
-Imports System.Collections.Generic
-Imports System.ComponentModel.TypeDescriptor
-Imports System.Web.UI
 Public NotInheritable Class OLEDBConn
     Implements IDisposable
 
