@@ -176,12 +176,12 @@ namespace ADFinder.AppRegistry
         {
             get
             {
-                int num = Convert.ToInt32(this.hTableInt["DBS_LOCAL_FOREGROUND_IDX"]);
-                if ((num < 0) || (num > 1))
+                int foregroundIndex = Convert.ToInt32(this.hTableInt["DBS_LOCAL_FOREGROUND_IDX"]);
+                if ((foregroundIndex < 0) || (foregroundIndex > 1))
                 {
-                    num = 0;
+                    foregroundIndex = 0;
                 }
-                return num;
+                return foregroundIndex;
             }
             set
             {
