@@ -307,8 +307,7 @@ namespace ADFinder
                     }
                     if ((szWildCardKey != null) && valueName.Contains(szWildCardKey))
                     {
-                        string strValue = this.m_regKey.GetValue(valueName).ToString();
-                        this.hTableStr.Add(valueName, strValue);
+                        this.hTableStr.Add(valueName, this.m_regKey.GetValue(valueName).ToString());
                     }
                 }
                 catch (Exception exception)
@@ -357,9 +356,9 @@ namespace ADFinder
             }
             catch
             {
-                string str = "Error: ParseString(): number of string arguments must be " + argsNumPerElement.ToString() + " :\n\r Input String:\n\r<" + stringToParse + ">";
-                AppLogger.LogMsgErr1(str);
-                MessageBox.Show(str, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                string message = "Error: ParseString(): number of string arguments must be " + argsNumPerElement.ToString() + " :\n\r Input String:\n\r<" + stringToParse + ">";
+                AppLogger.LogMsgErr1(message);
+                MessageBox.Show(message, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 result = null;
             }
             return result;
