@@ -36,9 +36,9 @@ namespace ADFinder
             // Opens the event if the listener made it, otherwise creates it. Being manual-reset,
             // it stays set until the listener resets it, so the request is not lost if no one is
             // waiting yet.
-            EventWaitHandle exitExternalRequestEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_SIMULATE_ICON_CLICK_REQUEST_EVENT, out bCreated);
-            if (exitExternalRequestEvent != null)
-                exitExternalRequestEvent.Set();
+            EventWaitHandle simulateClickEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_SIMULATE_ICON_CLICK_REQUEST_EVENT, out bCreated);
+            if (simulateClickEvent != null)
+                simulateClickEvent.Set();
         }
         public static void ExternalExitProcessRequest(int delayAfterClose_ms)
         {
@@ -80,9 +80,8 @@ namespace ADFinder
 
             // Create events if they were not there
             bool bPrevCreated;
-            // Despite its name, this holds the done event that ExternalExitProcessRequest waits
-            // on.
-            EventWaitHandle gracefullExitEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_INTERPROCESS_DONE_EVENT, out bPrevCreated);
+            // This holds the done event that ExternalExitProcessRequest waits on.
+            EventWaitHandle interProcessDoneEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_INTERPROCESS_DONE_EVENT, out bPrevCreated);
             EventWaitHandle simulateClickEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_SIMULATE_ICON_CLICK_REQUEST_EVENT, out bPrevCreated);
             EventWaitHandle exitExternalRequestEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_GRACFULL_EXIT_REQUEST_EVENT, out bPrevCreated);
             WaitHandle[] waitHandles;
@@ -102,7 +101,7 @@ namespace ADFinder
                        m_parentForm.notifyIcon1_Click(null,null);
                        // A waiting ExternalExitProcessRequest therefore also returns after a click
                        // request.
-                       gracefullExitEvent.Set(); 
+                       interProcessDoneEvent.Set(); 
                         break;
 
                     case 1:
@@ -119,7 +118,7 @@ namespace ADFinder
             }
 
             // Signal that everything is done and it's safe to destroy our process
-            gracefullExitEvent.Set();
+            interProcessDoneEvent.Set();
         }
     }
 }
