@@ -386,7 +386,7 @@ namespace ADFinder
 			//---------------------------------------------
 			public int searchStrLen2TOP(string searchString)
 			{
-				int[] a = 
+				int[] topBySearchLen = 
 					{   20, 40, 100, 200, 
 						500,
 						1000, 
@@ -395,7 +395,7 @@ namespace ADFinder
 						50000
 					};
 				m_TOP                                = 
-					a[Math.Min(searchString.Length, a.Length-1)];
+					topBySearchLen[Math.Min(searchString.Length, topBySearchLen.Length-1)];
 				m_currentMinRecordsToUseCachedResults      = m_TOP - 1;
 				m_minRecordsToUseCachedResults             = m_TOP - 1;
 				return m_TOP;
@@ -409,10 +409,10 @@ namespace ADFinder
 				// True when the new string is shorter than the last one; a shorter query can only
 				// reuse the cache if that exact string was stored earlier, and a longer one only if
 				// it extends the last one.
-				bool bGrowingLen  = (currentNumOfChars < m_lastSearchStrLength);
+				bool bShrinkingLen  = (currentNumOfChars < m_lastSearchStrLength);
 				bool bReturn              = false;
 
-				if (bGrowingLen == true) 
+				if (bShrinkingLen == true) 
 				{
 					if(m_searchStrIdx >= 0)
 					{
@@ -471,11 +471,11 @@ namespace ADFinder
 						bNonOneCharAdded  = currentNumOfChars > lastNumOfChars + 1;
 						if(bNonOneCharAdded == true)
 						{
-							string sza = m_lastSearchStr;
+							string szPrefix = m_lastSearchStr;
 							for(int i = lastNumOfChars; i < currentNumOfChars; i++)
 							{
-								sza += searchString[i];
-								AddSearchStrings(sza);
+								szPrefix += searchString[i];
+								AddSearchStrings(szPrefix);
 							}
 						}
 					}
