@@ -683,18 +683,18 @@ namespace ADFinder
             hTable.Add("SI_SEARCH_DEPARTMENT",1);
             hTable.Add("SI_SEARCH_TITLE",1);
             hTable.Add("SI_SEARCH_NOTES",0);
-            hTable.Add("SI_SEARCH_METHOD_NAME",1);
-            hTable.Add("SI_SEARCH_METHOD_SURNAME",1);
+            hTable.Add("SI_SEARCH_METHOD_NAME",SiSearchMethod_LookFor_StartsWith);
+            hTable.Add("SI_SEARCH_METHOD_SURNAME",SiSearchMethod_LookFor_StartsWith);
             // For the search methods, names and e-mail default to 1 and the other fields default
             // to 2. What each number means is decided by the search code that reads them.
-            hTable.Add("SI_SEARCH_METHOD_PHONE",2);
-            hTable.Add("SI_SEARCH_METHOD_FAX",2);
-            hTable.Add("SI_SEARCH_METHOD_MOBILE",2);
-            hTable.Add("SI_SEARCH_METHOD_OFFICE",2);
-            hTable.Add("SI_SEARCH_METHOD_EMAIL",1);
-            hTable.Add("SI_SEARCH_METHOD_DEPARTMENT",2);
-            hTable.Add("SI_SEARCH_METHOD_TITLE",2);
-            hTable.Add("SI_SEARCH_METHOD_NOTES",2);
+            hTable.Add("SI_SEARCH_METHOD_PHONE",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_FAX",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_MOBILE",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_OFFICE",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_EMAIL",SiSearchMethod_LookFor_StartsWith);
+            hTable.Add("SI_SEARCH_METHOD_DEPARTMENT",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_TITLE",SiSearchMethod_LookFor_Contains);
+            hTable.Add("SI_SEARCH_METHOD_NOTES",SiSearchMethod_LookFor_Contains);
             hTable.Add("SI_SEARCH_RESULT_INCLUDE_PHONE",0);
             // Stored as a string, unlike the other defaults, but Convert.ToInt32 in FormWidth
             // still reads it as 450.
