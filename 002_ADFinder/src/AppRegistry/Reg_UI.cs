@@ -22,7 +22,7 @@ namespace ADFinder.AppRegistry
             int scrWidth, scrHeight;
             int formWidth, formHeight;
             Point formLocation;
-            string formRatioLoc, formRatioSize;
+            string formRatioX, formRatioY;
 
             Rectangle winArea = SystemInformation.WorkingArea;
             scrWidth = winArea.Width;
@@ -40,12 +40,12 @@ namespace ADFinder.AppRegistry
                 
             // Ratios are ten-thousandths of the working area, truncated by integer division. An x
             // of 960 on a 1920-wide area gives 5000.
-            formRatioLoc = (((formLocation.X-4)*10000/scrWidth)).ToString();
-            formRatioSize = (((formLocation.Y-2)*10000/scrHeight)).ToString();
+            formRatioX = (((formLocation.X-4)*10000/scrWidth)).ToString();
+            formRatioY = (((formLocation.Y-2)*10000/scrHeight)).ToString();
 
             // The size part is fixed and does not follow the computed width and height.
             AddHashTable(htCustomerParams, hTableStr, "UI_FORM_RATIO_RECT", 
-                "[" + formRatioLoc + "," + formRatioSize + "," + 4960 +"," + 3582 + "]" );
+                "[" + formRatioX + "," + formRatioY + "," + 4960 +"," + 3582 + "]" );
 
             AddHashTable(htCustomerParams, hTableInt, "UI_THEME_PROFILE_NUM", 18);
 
