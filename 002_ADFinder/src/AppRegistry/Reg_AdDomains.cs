@@ -66,13 +66,13 @@ namespace ADFinder.AppRegistry
             get
             {
                 // Built fresh on each get, so changes to the returned list do not reach the table.
-                StringCollection panelList = new StringCollection();
+                StringCollection domainNames = new StringCollection();
                 foreach (String nextVal in hTableStr.Values)
                 {
-                    panelList.Add(nextVal);
+                    domainNames.Add(nextVal);
                 }
 
-                return panelList;
+                return domainNames;
             }
         }
     }
