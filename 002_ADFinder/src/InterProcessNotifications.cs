@@ -79,11 +79,11 @@ namespace ADFinder
             bool bContinueWaiting = true;
 
             // Create events if they were not there
-            bool bPrevCreated;
+            bool bCreated;
             // This holds the done event that ExternalExitProcessRequest waits on.
-            EventWaitHandle interProcessDoneEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_INTERPROCESS_DONE_EVENT, out bPrevCreated);
-            EventWaitHandle simulateClickEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_SIMULATE_ICON_CLICK_REQUEST_EVENT, out bPrevCreated);
-            EventWaitHandle exitExternalRequestEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_GRACFULL_EXIT_REQUEST_EVENT, out bPrevCreated);
+            EventWaitHandle interProcessDoneEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_INTERPROCESS_DONE_EVENT, out bCreated);
+            EventWaitHandle simulateClickEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_SIMULATE_ICON_CLICK_REQUEST_EVENT, out bCreated);
+            EventWaitHandle exitExternalRequestEvent = new EventWaitHandle(false, EventResetMode.ManualReset, SZ_EXTERNAL_PROCESS_GRACFULL_EXIT_REQUEST_EVENT, out bCreated);
             WaitHandle[] waitHandles;
 
             // The array order fixes the switch cases below. WaitAny returns the lowest signalled
