@@ -406,8 +406,7 @@ namespace ADFinder.ADServices
 
 		private static string GetLDAPConnString(string szDomainName)
 		{
-		    string szLDAPConnString = "LDAP://" + szDomainName;
-		    return szLDAPConnString;
+		    return "LDAP://" + szDomainName;
 			
 		}
 
@@ -418,13 +417,13 @@ namespace ADFinder.ADServices
 		/// </summary>
 		public static bool GetDefaultAdPath(ref string szDefaultAdPath)
 		{
-			bool KwResult = false;
+			bool bResult = false;
 			if (GetDefaultDomainName(ref szDefaultAdPath))
 			{
 				szDefaultAdPath = GetLDAPConnString(szDefaultAdPath);
-				KwResult = (szDefaultAdPath != null);
+				bResult = (szDefaultAdPath != null);
 			}
-			return KwResult;
+			return bResult;
 		}
 	}
 }
