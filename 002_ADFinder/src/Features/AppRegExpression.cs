@@ -17,8 +17,7 @@ namespace ADFinder.Features
         {
             get
             {
-                SortedList slRegExpressionList = AppReg.Instance.RegExpressionRulesList;
-                return (slRegExpressionList.Count > 0);
+                return (AppReg.Instance.RegExpressionRulesList.Count > 0);
             }
         }
 
@@ -29,25 +28,25 @@ namespace ADFinder.Features
         static public bool ApplyCustomerRulesOnRow(ref Dictionary<string, string> regExpInOutVarslist, ref RegExpression.eRegExpCommand regExpResponse)
         {
             SortedList slRegExpressionList = AppReg.Instance.RegExpressionRulesList;
-            bool retb = false;
+            bool bAnyRuleApplied = false;
             foreach (string szRegExp in slRegExpressionList.Values)
             {
                 // The response is reset before each rule so that a rejection from one rule does
                 // not carry over to the next.
                 regExpResponse = RegExpression.eRegExpCommand.CMD_NONE;
-                bool rettb = RegExpression.ApplyRule(szRegExp, ref regExpInOutVarslist, ref regExpResponse);
+                bool bRuleApplied = RegExpression.ApplyRule(szRegExp, ref regExpInOutVarslist, ref regExpResponse);
                 if (regExpResponse == RegExpression.eRegExpCommand.CMD_REJECT_RECORD)
                 {
                     // A rejection stops further rules and returns that rule's result, which is
                     // false when the rejection branch was taken.
-                    return rettb;
+                    return bRuleApplied;
                 }
-                if (rettb)
+                if (bRuleApplied)
                 {
-                    retb = true;
+                    bAnyRuleApplied = true;
                 }
             }
-            return retb;
+            return bAnyRuleApplied;
         }
     }
 }

@@ -128,13 +128,13 @@ namespace ADFinder.Features
                 return url;
             }
 
-            string[] parseComma = { "$*", "*$" };
+            string[] placeholderMarkers = { "$*", "*$" };
             // Placeholders are wrapped as $*...*$; splitting on both markers yields alternating
             // literal text and <...> placeholder pieces, and RemoveEmptyEntries drops the empty
             // piece before a template that starts with a marker.
-            string[] EmpUrlElements = url.Trim().Split(parseComma, StringSplitOptions.RemoveEmptyEntries);
+            string[] EmpUrlElements = url.Trim().Split(placeholderMarkers, StringSplitOptions.RemoveEmptyEntries);
             
-            string composedEmpPhotoUrl = String.Empty;
+            string composedUrl = String.Empty;
             foreach (string el in EmpUrlElements)
             {
                 // A piece is treated as a placeholder only when it starts with '<'; any other
@@ -142,14 +142,14 @@ namespace ADFinder.Features
                 // unchanged.
                 if (el[0] == '<')
                 {
-                    composedEmpPhotoUrl += ParseElement(el, dgvRowColNameValuesList);
+                    composedUrl += ParseElement(el, dgvRowColNameValuesList);
                 }
                 else
                 {
-                    composedEmpPhotoUrl += el;
+                    composedUrl += el;
                 }
             }
-            return composedEmpPhotoUrl;
+            return composedUrl;
 
         }
 
@@ -165,10 +165,10 @@ namespace ADFinder.Features
             string composedElStr = string.Empty;
             try
             {
-                string[] parseCommaAndSpace = { "<", ">", "[", "]" };
+                string[] elementDelimiters = { "<", ">", "[", "]" };
                 // Splitting on < > [ ] leaves the column name first and each function second
                 // onward, e.g. "<CoreID[Range:2,-1]>" gives "CoreID" and "Range:2,-1".
-                string[] parsedElements = el.Trim().Split(parseCommaAndSpace, StringSplitOptions.RemoveEmptyEntries);
+                string[] parsedElements = el.Trim().Split(elementDelimiters, StringSplitOptions.RemoveEmptyEntries);
                 
                 int i;
                 if (parsedElements.Length > 0)

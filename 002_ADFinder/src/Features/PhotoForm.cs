@@ -316,7 +316,7 @@ namespace ADFinder.Features
             // The form is hidden and the timer paused while size and fonts change, so no tick
             // re-enters this method mid-layout; the saved timer state is restored at the end.
             Visible = false;
-            bool b = timer1.Enabled;
+            bool bTimerWasEnabled = timer1.Enabled;
             timer1.Enabled = false;
 
             if (photoFormType == PhotoFormType.Basic)
@@ -329,8 +329,7 @@ namespace ADFinder.Features
             {
                 // Width grows by 7/4 of the current width, e.g. 145 becomes 253; this assumes the
                 // form was last set to the basic width, otherwise repeated calls keep widening it.
-                Size sz = new Size(Width * 7 / 4, m_FormPhotoHeight);
-                this.Size = sz;
+                this.Size = new Size(Width * 7 / 4, m_FormPhotoHeight);
                 panelInfo.Visible = true;
             }
 
@@ -355,7 +354,7 @@ namespace ADFinder.Features
 
             Visible = true;
 
-            timer1.Enabled = b; ;
+            timer1.Enabled = bTimerWasEnabled; ;
 
         }
 
