@@ -59,8 +59,7 @@ namespace ADFinder.Utils.Imaging
 			{
 				scaleVal = (double)destW / currW;
 			}
-			Size sz = new Size((int)(currW * scaleVal), (int)(currH * scaleVal));
-			return sz; 
+			return new Size((int)(currW * scaleVal), (int)(currH * scaleVal));
 		}
 	}
 }
