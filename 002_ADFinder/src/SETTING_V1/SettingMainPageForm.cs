@@ -323,7 +323,7 @@ namespace ADFinder.SETTING_V1
             myGridTable1.EnableHeadersVisualStyles = false;
             // This is the grid's own header style object, so the changes made through it below
             // apply to the headers.
-            DataGridViewCellStyle colHeaderStyle1 = myGridTable1.ColumnHeadersDefaultCellStyle;
+            DataGridViewCellStyle colHeaderStyle = myGridTable1.ColumnHeadersDefaultCellStyle;
             myGridTable1.RowHeadersVisible = false;
             myGridTable1.ColumnHeadersVisible = true;
 
@@ -331,11 +331,11 @@ namespace ADFinder.SETTING_V1
             // Replaces the row height of 35 set in the designer.
             myGridTable1.MyRowHeight = 30;
 
-            Color c1 = Color.FromArgb(255, 250, 250, 250);
-            colHeaderStyle1.BackColor = Color.FromArgb(255, Color.Cyan);
-            colHeaderStyle1.Font = new Font(colHeaderStyle1.Font.FontFamily, colHeaderStyle1.Font.Size, FontStyle.Bold);
-            myGridTable1.GridColor = c1;
-            colHeaderStyle1.ForeColor = Color.FromArgb(255, 24, 102, 139);
+            Color gridLineColor = Color.FromArgb(255, 250, 250, 250);
+            colHeaderStyle.BackColor = Color.FromArgb(255, Color.Cyan);
+            colHeaderStyle.Font = new Font(colHeaderStyle.Font.FontFamily, colHeaderStyle.Font.Size, FontStyle.Bold);
+            myGridTable1.GridColor = gridLineColor;
+            colHeaderStyle.ForeColor = Color.FromArgb(255, 24, 102, 139);
 
 
             //
