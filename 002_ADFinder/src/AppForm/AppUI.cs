@@ -363,17 +363,17 @@ namespace ADFinder.AppForm
             {
                 UI_THEME_TITLE_COLOR = Color.White;
 
-                Color nd;
+                Color color;
 
-                nd = Color.Navy;
-                UI_THEME_TOP_START_COLOR = nd;
-                UI_THEME_BOTTOM_START_COLOR = nd;
+                color = Color.Navy;
+                UI_THEME_TOP_START_COLOR = color;
+                UI_THEME_BOTTOM_START_COLOR = color;
 
                 UI_THEME_TOP_GLASS_STYLE_ENB = true;
                 UI_THEME_BOTTOM_GLASS_STYLE_ENB = true;
 
-                nd = Color.White;
-                UI_THEME_GLASS_GLOW_COLOR = nd;
+                color = Color.White;
+                UI_THEME_GLASS_GLOW_COLOR = color;
                 UI_THEME_GLASS_GLOW_ENB = true;
             }
         }
@@ -382,11 +382,11 @@ namespace ADFinder.AppForm
         {
             public AppUI_Profile205()
             {
-                Color nd;
+                Color color;
 
-                nd = Color.Blue;
-                UI_THEME_TOP_START_COLOR = nd;
-                UI_THEME_BOTTOM_START_COLOR = nd;
+                color = Color.Blue;
+                UI_THEME_TOP_START_COLOR = color;
+                UI_THEME_BOTTOM_START_COLOR = color;
             }
         }
 
@@ -394,11 +394,11 @@ namespace ADFinder.AppForm
         {
             public AppUI_Profile206()
             {
-                Color nd;
+                Color color;
 
-                nd = Color.Purple;
-                UI_THEME_TOP_START_COLOR = nd;
-                UI_THEME_BOTTOM_START_COLOR = nd;
+                color = Color.Purple;
+                UI_THEME_TOP_START_COLOR = color;
+                UI_THEME_BOTTOM_START_COLOR = color;
             }
         }
 
