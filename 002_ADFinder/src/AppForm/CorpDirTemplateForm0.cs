@@ -115,25 +115,25 @@ namespace ADFinder.AppForm
 
         private void DrawFormBackground()
         {
-            Color color1;
-            Color color2;
+            Color startColor;
+            Color endColor;
 
             // Swaps the gradient direction on each tick, so two ticks bring the colours back to
             // where they started.
             if (bDrawMode)
             {
-                color1 = darkBlueColor;
-                color2 = brightBlueColor;
+                startColor = darkBlueColor;
+                endColor = brightBlueColor;
             }
             else
             {
-                color1 = brightBlueColor;
-                color2 = darkBlueColor;
+                startColor = brightBlueColor;
+                endColor = darkBlueColor;
             }
             bDrawMode = !bDrawMode;
 
             var rect = new RectangleF(0, 0, this.Width, this.Height);
-            GuiHelper.DrawLinearGradientVerticalRect(this, null, color1, color2, rect);
+            GuiHelper.DrawLinearGradientVerticalRect(this, null, startColor, endColor, rect);
         }
 
         private void glassButtonOk_Click(object sender, EventArgs e)
@@ -148,16 +148,16 @@ namespace ADFinder.AppForm
             this.Close();
         }
 
-        private void AboutForm_Load(object sender, EventArgs e)
+        private void CorpDirTemplateForm0_Load(object sender, EventArgs e)
         {
             // The banner is scaled to fit the box height (Vertical) or width (Horizontal); -1
             // appears to leave the other side free. The old bitmap is disposed only after the new
             // one is assigned, so the PictureBox never refers to a disposed image.
             var image = ((Bitmap)pictureBoxTop.Image);
             if (_TopPanelImageResizing == TopPanelImageResizing.Vertical)
-                pictureBoxTop.Image = (Bitmap)ImageHelper.ResizeImage(image, -1, pictureBoxTop.Height);
+                pictureBoxTop.Image = ImageHelper.ResizeImage(image, -1, pictureBoxTop.Height);
             else
-                pictureBoxTop.Image = (Bitmap)ImageHelper.ResizeImage(image, pictureBoxTop.Width, -1);
+                pictureBoxTop.Image = ImageHelper.ResizeImage(image, pictureBoxTop.Width, -1);
 
             image.Dispose();
         }
@@ -334,7 +334,7 @@ namespace ADFinder.AppForm
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "CorpDirTemplateForm";
             this.TopMost = true;
-            this.Load += new System.EventHandler(this.AboutForm_Load);
+            this.Load += new System.EventHandler(this.CorpDirTemplateForm0_Load);
             ((System.ComponentModel.ISupportInitialize)(this.pictureBoxTop)).EndInit();
             this.panelTop.ResumeLayout(false);
             this.panelBottom.ResumeLayout(false);
