@@ -127,7 +127,7 @@ namespace ADFinder.AppForm
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "CorpDirTemplateForm";
             this.TopMost = true;
-            this.Load += new System.EventHandler(this.AboutForm_Load);
+            this.Load += new System.EventHandler(this.CorpDirTemplateForm1_Load);
             ((System.ComponentModel.ISupportInitialize)(this.pictureBoxTop)).EndInit();
             this.panelTop.ResumeLayout(false);
             this.panelBottom.ResumeLayout(false);

@@ -86,20 +86,20 @@ namespace ADFinder.AppForm
         /// </summary>
         private void DrawFormBackground()
         {
-            Color darkColor, brightColor;
+            Color startColor, endColor;
             if (bDrawMode)
             {
-                darkColor = darkBlueColor;
-                brightColor = brightBlueColor;
+                startColor = darkBlueColor;
+                endColor = brightBlueColor;
             }
             else
             {
-                darkColor = brightBlueColor;
-                brightColor = darkBlueColor;
+                startColor = brightBlueColor;
+                endColor = darkBlueColor;
             }
             bDrawMode = !bDrawMode;
             RectangleF rectF = new Rectangle(0, 0, Width, Height);
-            GuiHelper.DrawLinearGradientVerticalRect(this, null, darkColor, brightColor, rectF);
+            GuiHelper.DrawLinearGradientVerticalRect(this, null, startColor, endColor, rectF);
         }
         private void glassButtonOk_Click(object sender, EventArgs e)
         {
@@ -113,7 +113,7 @@ namespace ADFinder.AppForm
             this.DialogResult = DialogResult.OK;
             this.Close();
         }
-        private void AboutForm_Load(object sender, EventArgs e)
+        private void CorpDirTemplateForm1_Load(object sender, EventArgs e)
         {
             Bitmap bmp = (Bitmap)pictureBoxTop.Image;
 
