@@ -197,26 +197,26 @@ namespace ADFinder.DBS
                 m_oUsersTable.Clear();
 
                 // ADO GetRows returns a [field, record] array, so dimension 1 is the record count
-                // and dimension 0 the field count, despite the variable names.
+                // and dimension 0 the field count.
                 var rows = (object[,])m_rs.GetRows(numOfRows, BookmarkEnum.adBookmarkCurrent, m_oUsersTableColumnsNames);
                 if (m_bAbort == true)
                     return (null);
 
-                int numOfColumns = rows.GetLength(1); //cols
-                int numOfRows2 = rows.GetLength(0);
-                if (numOfColumns == 0)
+                int numOfRecords = rows.GetLength(1);
+                int numOfFields = rows.GetLength(0);
+                if (numOfRecords == 0)
                 {
                     AppLogger.LogMsgInfo3("Sync Process: RemoteDb.cs::GetRows[1]: return due to (numOfRetrievedRows==0), m_oUsersTable=" + m_oUsersTable.ToString());
                     m_getRowsFailureCounter = 0;
                     return (m_oUsersTable);
                 }
 
-                for (int j = 0; j < numOfColumns; j++)
+                for (int j = 0; j < numOfRecords; j++)
                 {
                     try
                     {
                         DataRow userRow = m_oUsersTable.NewRow();
-                        for (int k = 0; k < numOfRows2; k++)
+                        for (int k = 0; k < numOfFields; k++)
                         {
                             String columnName = m_oUsersTableColumnsNames.GetValue(k).ToString();
                             userRow[columnName] = rows.GetValue(k, j);
@@ -303,8 +303,7 @@ namespace ADFinder.DBS
 
         static public String GetLDAPConnString(String szDomainName)
         {
-            String szLDAPConnString = "LDAP://" + szDomainName;
-            return (szLDAPConnString);
+            return ("LDAP://" + szDomainName);
         }
     }
 }

@@ -165,20 +165,20 @@ namespace ADFinder.DBS
                 if (m_bAbort)
                     return null;
 
-                // ADO GetRows returns an array indexed [field, record], so nMaxCol actually holds
-                // the number of records in this batch and nMaxRow the number of fields.
-                int nMaxCol = recordsArray.GetLength(1);    // It is Reversed	 = Total Number Of Fields (or ordered items)!
-                int nMaxRow = recordsArray.GetLength(0);    // It is Reversed	 = Total Record(s)	 [each of them has a list of items]
+                // ADO GetRows returns an array indexed [field, record], so numOfRecords holds the
+                // number of records in this batch and numOfFields the number of fields.
+                int numOfRecords = recordsArray.GetLength(1);
+                int numOfFields = recordsArray.GetLength(0);
 
                 // Check if no rows retrieved
-                if (nMaxCol == 0)
+                if (numOfRecords == 0)
                 {
                     AppLogger.LogMsgInfo3("Sync Process: RemoteDb.cs::GetRows[1]: return due to (numOfRetrievedRows==0), m_oUsersTable=" + m_oUsersTable.ToString());
                     m_getRowsFailureCounter = 0;
                     return m_oUsersTable;
                 }
 
-                for (int nIdxRow = 0; nIdxRow < nMaxCol; nIdxRow++)	// In-batch row record identifier
+                for (int nIdxRow = 0; nIdxRow < numOfRecords; nIdxRow++)	// In-batch row record identifier
                 {
                     // A failing record is logged and skipped without being counted in
                     // TotalRowsCnt. This includes a non-numeric userAccountControl, which throws
@@ -190,7 +190,7 @@ namespace ADFinder.DBS
                             m_RowVals[i] = null;
 
                         // Process the row record
-                        if (ProcessRowRecord(recordsArray, nIdxRow, nMaxRow, ref m_RowVals))
+                        if (ProcessRowRecord(recordsArray, nIdxRow, numOfFields, ref m_RowVals))
                         {
                             // Accept the row and Load it into the user Table; ready for quering
                             m_oUsersTable.LoadDataRow(m_RowVals, true);
@@ -504,7 +504,7 @@ namespace ADFinder.DBS
 
             }
             catch (Exception e) {
-                String sss = e.Message.ToString();
+                String szErrMsg = e.Message.ToString();
                 AppLogger.LogMsgInfo3("Sync Process: The specified domain either does not exist or could not be contacted");
                 return false;
             }
@@ -515,8 +515,7 @@ namespace ADFinder.DBS
         // Returns a string, such as "LDAP://DC=corp,DC=example"
         private string GetLDAPConnString(string szDomainName)
         {
-            string szLDAPserver = "LDAP://" + szDomainName;
-            return szLDAPserver;
+            return "LDAP://" + szDomainName;
         }
     }
 }
