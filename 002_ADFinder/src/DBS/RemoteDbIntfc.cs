@@ -83,7 +83,7 @@ namespace ADFinder.DBS
             bool bIsUserProfileAttemptToChange = false;
             // Any non-empty sn or givenName counts as having a name.
             bool bHasNames = false; //avoid users WITHOUT names records
-            bool bIsAcctEnabled = true;
+            bool bAccept = true;
 
             String szDebugRowItems = String.Empty;
             int numOfColumns = rowRecord.ItemArray.Length;
@@ -167,7 +167,7 @@ namespace ADFinder.DBS
                             {
                                 int nAccountControlFlags = Convert.ToInt32(szNewValue);
                                 if ((nAccountControlFlags & ACCOUNTDISABLE) > 0)
-                                    bIsAcctEnabled = false; //disabled account
+                                    bAccept = false; //disabled account
                             }
                             break;
                         case "telephoneNumber": //userAttribute.adDbsColName: "telephoneNumber"           
@@ -211,13 +211,13 @@ namespace ADFinder.DBS
                     nNumOfPhoneNumbers++;
                 if ((nMobileNumber != -1) && rowRecord[nMobileNumber].ToString().Length > 0)
                     nNumOfPhoneNumbers++;
-                if (bIsAcctEnabled)
-                    bIsAcctEnabled = (nNumOfPhoneNumbers > 0);
+                if (bAccept)
+                    bAccept = (nNumOfPhoneNumbers > 0);
             }
 
             // Avoid "Names" which don't have neither "fisrtName" nor "LastName" 
             if ((_AppReg.DbsAD_AvoidNoNamesRecord == 1) && (bHasNames == false))  //Don´t analyze the row because it has not fisrt and last name
-                bIsAcctEnabled = false;
+                bAccept = false;
 
             if (_nLoggerTraceLevel >= 100)
             {
@@ -238,7 +238,7 @@ namespace ADFinder.DBS
                 AppLogger.LogMsgInfo4("AD Row:" + _TotalRowsCnt.ToString() + " " + _TotalAcceptedRowsCnt.ToString() + " " + szDebugRowItems);
             }
 
-            return (bIsAcctEnabled);
+            return (bAccept);
         }
 
         /// <summary>
