@@ -299,7 +299,7 @@ namespace ADFinder.DBS
       private void ReadFileExcel(String szExcelFilePathName, ref DataTable dt)
       {
           // Only the value 1 selects OLE DB. Any other registry value uses ExcelDataReader.
-          if (AppReg.Instance.IsExcelUseOledbFlag == (int)(1))
+          if (AppReg.Instance.IsExcelUseOledbFlag == 1)
           {
               Oledb_ReadExcelFileToTable(szExcelFilePathName, ref dt);
           }

@@ -938,7 +938,7 @@ namespace ADFinder.DBS
 
                     if (dataSource.Equals("") == false)
                     {
-                        remHandle = (RemoteDbIntfc)new RemoteAD();
+                        remHandle = new RemoteAD();
 
                         if (remHandle != null)
                         {
@@ -968,11 +968,11 @@ namespace ADFinder.DBS
                         dataColName = RemoteDataSources[data_colName].ToString();
                     }
 
-                    remHandle = (RemoteDbIntfc)new RemoteExcel(dataColName);
+                    remHandle = new RemoteExcel(dataColName);
 
                     if (remHandle != null)
                     {
-                        remHandle.DataSourceUrl = (string)RemoteDataSources[key].ToString();
+                        remHandle.DataSourceUrl = RemoteDataSources[key].ToString();
                         remHandle.DataSourceType = key;
                         RemoteDbsList.Add(remHandle);
                     }
