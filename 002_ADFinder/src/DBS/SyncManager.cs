@@ -449,8 +449,7 @@ namespace ADFinder.DBS
             }
             catch (Exception exception)
             {
-                string msg = "SyncManage.cs: SyncThreadProc exception.\r\n" + exception.ToString();
-                AppLogger.LogMsgErr0(msg);
+                AppLogger.LogMsgErr0("SyncManage.cs: SyncThreadProc exception.\r\n" + exception.ToString());
             }
 
             AppLogger.LogMsgInfo3("SyncMAnager.cs: SyncThreadProc: #6: exiting thread");
@@ -653,19 +652,19 @@ namespace ADFinder.DBS
 
                     bool openCondition = rdb.Open();
 
-                    string szMsg;
+                    string szSourceName;
                     // A null URL is logged as "Default", the name it was given in
                     // FillRemoteDbsList.
                     if (rdb.DataSourceUrl == null)
                     {
-                        szMsg = "Default";
+                        szSourceName = "Default";
                     }
                     else
                     {
-                        szMsg = rdb.DataSourceUrl;
+                        szSourceName = rdb.DataSourceUrl;
                     }
 
-                    AppLogger.LogMsgInfo1("RemoteDb Name (Domain): <" + szMsg + "> Open:" + openCondition);
+                    AppLogger.LogMsgInfo1("RemoteDb Name (Domain): <" + szSourceName + "> Open:" + openCondition);
 
                     // An unreachable source only sends AdDomainNotFound. The remaining sources are
                     // still processed.
@@ -1156,9 +1155,7 @@ namespace ADFinder.DBS
         /// <param name="progressPercent"></param>
         public void NotifySyncProgress( SyncMgrMsgEventArgs.MsgType eMsgType, int progressPercent)
         {
-            SyncMgrMsgEventArgs evArgs =
-                new SyncMgrMsgEventArgs(eMsgType, progressPercent);
-            OnSyncManagerMsg(evArgs);
+            OnSyncManagerMsg(new SyncMgrMsgEventArgs(eMsgType, progressPercent));
         }
 
         #endregion
