@@ -173,8 +173,7 @@ namespace ADFinder.DBS
                     {
                         // The failing row is logged with its SQL and skipped; later rows are still
                         // inserted.
-                        string szMsg = "LocalDbSync PutDataTable failed.\r\n" + "m_cmd.CommandText:" + m_cmd.CommandText + "\r\n" + ex.ToString();
-                        AppLogger.LogMsgErr1(szMsg);
+                        AppLogger.LogMsgErr1("LocalDbSync PutDataTable failed.\r\n" + "m_cmd.CommandText:" + m_cmd.CommandText + "\r\n" + ex.ToString());
                     }
                     finally
                     {
@@ -183,14 +182,13 @@ namespace ADFinder.DBS
                 }
                 AppLogger.LogMsgInfo3("LocalDbSync:PutRows() *** seq #2");
             }
-            catch (Exception ex2)
+            catch (Exception ex)
             {
                 // Only an exception outside the per-row insert reaches here; it calls
                 // TransRollback and returns false.
                 TransRollback();
                 bRetVal = false;
-                string szMsg2 = "LocalDbSync PutRows DataTable failed-111.\r\n" + ex2.ToString();
-                AppLogger.LogMsgErr0(szMsg2);
+                AppLogger.LogMsgErr0("LocalDbSync PutRows DataTable failed-111.\r\n" + ex.ToString());
             }
 
             return bRetVal;
@@ -271,15 +269,15 @@ namespace ADFinder.DBS
             return "";
         }
 
-        private string ValidateRowValue(int FieldMaxLen, string szRow)
+        private string ValidateRowValue(int FieldMaxLen, string szValue)
         {
             // Cuts the value to FieldMaxLen characters; for example, 300 characters with a cap of
             // 255 keep the first 255.
-            if (szRow.Length > FieldMaxLen)
+            if (szValue.Length > FieldMaxLen)
             {
-                szRow = szRow.Remove(FieldMaxLen);
+                szValue = szValue.Remove(FieldMaxLen);
             }
-            return szRow;
+            return szValue;
         }
     }
 }
