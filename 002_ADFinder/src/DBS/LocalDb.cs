@@ -510,8 +510,8 @@ namespace ADFinder.DBS
 					}
 				}
 				string connString = LocalDbHandling.GetConnectString(szLocalDbsName);
-				SqlHelper z = new SqlHelper(SqlHelper.eDbsProvider.OleDbClient);
-				retVal = z.CreateTable(connString, szSqlTableName, tableColInfo,true);
+				SqlHelper sqlHelper = new SqlHelper(SqlHelper.eDbsProvider.OleDbClient);
+				retVal = sqlHelper.CreateTable(connString, szSqlTableName, tableColInfo,true);
 			}
 			catch(Exception ex)
 			{
