@@ -46,14 +46,14 @@ namespace ADFinder.DBS
                     sw.WriteLine(szHeader);
                 }
                 szRow = String.Empty;
-                int iRow = 0;
+                int nValues = 0;
                 foreach (DataRow row in dt.Rows)
                 {
                     szRow = String.Empty;
                     foreach (Object val in row.ItemArray)
                     {
                         szRow += DbsHelper.CsvField(val) + ",";
-                        iRow++;
+                        nValues++;
                     }
                     sw.WriteLine(szRow);
                 }
