@@ -284,18 +284,18 @@ namespace ExControls
         /// </summary>
         private CursorResizeType RoundCornerForm_DetectCursor()
         {
-            int num = Math.Abs((int) (Control.MousePosition.X - base.Location.X));
-            int num2 = Math.Abs((int) (Control.MousePosition.X - (base.Location.X + base.Width)));
-            int num3 = Math.Abs((int) (Control.MousePosition.Y - base.Location.Y));
-            int num4 = Math.Abs((int) (Control.MousePosition.Y - (base.Location.Y + base.Height)));
-            if (num < this.m_deltaX)
+            int distLeft = Math.Abs(Control.MousePosition.X - base.Location.X);
+            int distRight = Math.Abs(Control.MousePosition.X - (base.Location.X + base.Width));
+            int distTop = Math.Abs(Control.MousePosition.Y - base.Location.Y);
+            int distBottom = Math.Abs(Control.MousePosition.Y - (base.Location.Y + base.Height));
+            if (distLeft < this.m_deltaX)
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNWSE;
                     return CursorResizeType.TopLeft;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNESW;
                     return CursorResizeType.BottomLeft;
@@ -303,14 +303,14 @@ namespace ExControls
                 base.Cursor = Cursors.SizeWE;
                 return CursorResizeType.LeftLine;
             }
-            else if (num2 < this.m_deltaX)
+            else if (distRight < this.m_deltaX)
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNESW;
                     return CursorResizeType.TopRight;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNWSE;
                     return CursorResizeType.BottomRight;
@@ -320,12 +320,12 @@ namespace ExControls
             }
             else
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNS;
                     return CursorResizeType.TopLine;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNS;
                     return CursorResizeType.BottomLine;
