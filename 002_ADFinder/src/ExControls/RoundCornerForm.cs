@@ -184,9 +184,9 @@ namespace ExControls
         /// minFormHeight (150) away. For example, with the right edge at 1000, a left-side drag
         /// moves the left edge only while the cursor X is below 577.
         /// </summary>
-        private void OnMouseDown_SetResizingParams(CursorResizeType m_resizeType)
+        private void OnMouseDown_SetResizingParams(CursorResizeType resizeType)
         {
-            switch (m_resizeType)
+            switch (resizeType)
             {
                 case CursorResizeType.TopLeft:
                     this.changingX = this.rLeftX;
@@ -250,27 +250,27 @@ namespace ExControls
         /// </summary>
         protected void PropogateEvents(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
-                if (((!(control2 is DataGridView) && !(control2 is ComboBox)) && !(control2 is TextBox)) && !(control2 is Button))
+                if (((!(child is DataGridView) && !(child is ComboBox)) && !(child is TextBox)) && !(child is Button))
                 {
-                    control2.MouseDown += new MouseEventHandler(this.RoundRectForm_MouseDown);
-                    control2.MouseUp += new MouseEventHandler(this.RoundRectForm_MouseUp);
-                    control2.MouseMove += new MouseEventHandler(this.RoundRectForm_MouseMove);
+                    child.MouseDown += new MouseEventHandler(this.RoundRectForm_MouseDown);
+                    child.MouseUp += new MouseEventHandler(this.RoundRectForm_MouseUp);
+                    child.MouseMove += new MouseEventHandler(this.RoundRectForm_MouseMove);
                 }
-                this.PropogateEvents(control2);
+                this.PropogateEvents(child);
             }
         }
 
         protected void ResumeLayoutSubControls(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
                 // Exact type match, so classes derived from Panel are skipped. Only direct
                 // children are affected.
-                if (control2.GetType() == typeof(Panel))
+                if (child.GetType() == typeof(Panel))
                 {
-                    control2.ResumeLayout(false);
+                    child.ResumeLayout(false);
                 }
             }
             this.ResumeLayout(true);
@@ -464,11 +464,11 @@ namespace ExControls
 
         protected void SuspendLayoutSubControls(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
-                if (control2.GetType() == typeof(Panel))
+                if (child.GetType() == typeof(Panel))
                 {
-                    control2.SuspendLayout();
+                    child.SuspendLayout();
                 }
             }
             this.SuspendLayout();
