@@ -191,49 +191,49 @@ namespace ExControls
                 case CursorResizeType.TopLeft:
                     this.changingX = this.rLeftX;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.TopLine:
                     this.changingX = null;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(-1, -1, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(-1, -1, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.TopRight:
                     this.changingX = this.rRightX;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.BottomLeft:
                     this.changingX = this.rLeftX;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.BottomLine:
                     this.changingX = null;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(-1, -1, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(-1, -1, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.BottomRight:
                     this.changingX = this.rRightX;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.LeftLine:
                     this.changingX = this.rLeftX;
                     this.changingY = null;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, -1, -1);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, -1, -1);
                     return;
 
                 case CursorResizeType.RightLine:
                     this.changingX = this.rRightX;
                     this.changingY = null;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, -1, -1);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, -1, -1);
                     return;
 
                 case CursorResizeType.None:
@@ -520,7 +520,7 @@ namespace ExControls
             {
                 CreateParams createParams = base.CreateParams;
                 // 0x20000 is CS_DROPSHADOW; it gives the borderless window a shadow.
-                createParams.ClassStyle |= 0x20000;
+                createParams.ClassStyle |= CS_DROPSHADOW;
                 return createParams;
             }
         }
