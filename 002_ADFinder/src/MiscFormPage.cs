@@ -67,9 +67,9 @@ namespace ADFinder
 		{
 			// #1: Window size 
 			if( rButNormal.Checked )
-				FinderRegistry.FormWidth = 450;
+				FinderRegistry.FormWidth = (int) Common.FormSize.Normal;
 			else 
-				FinderRegistry.FormWidth = 700;
+				FinderRegistry.FormWidth = (int) Common.FormSize.Large;
 
 			// #2: Fading out duration
 			AppReg.Instance.HideFormFadingTimeout = (int)NumUpDn_FadingOutDuration.Value * 1000;
