@@ -216,8 +216,7 @@ namespace ADFinder
 					// copies to bitmap the background under labels once and update them
 					if (lbl.DynamicTextChangeEnabled)
 					{
-						Point p = c.Location;
-						Rectangle r = new Rectangle(p.X, c.Location.Y, c.Width, c.Height);
+						Rectangle r = new Rectangle(c.Location.X, c.Location.Y, c.Width, c.Height);
 						// The copy is a new bitmap that outlives m_backgroundBmp, which is
 						// disposed below.
 						rectBmp = CopyFromImage(m_backgroundBmp, r);
