@@ -184,56 +184,56 @@ namespace ExControls
         /// minFormHeight (150) away. For example, with the right edge at 1000, a left-side drag
         /// moves the left edge only while the cursor X is below 577.
         /// </summary>
-        private void OnMouseDown_SetResizingParams(CursorResizeType m_resizeType)
+        private void OnMouseDown_SetResizingParams(CursorResizeType resizeType)
         {
-            switch (m_resizeType)
+            switch (resizeType)
             {
                 case CursorResizeType.TopLeft:
                     this.changingX = this.rLeftX;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.TopLine:
                     this.changingX = null;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(-1, -1, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(-1, -1, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.TopRight:
                     this.changingX = this.rRightX;
                     this.changingY = this.rTopY;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, this.rBottomY.i - 150, -1);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, this.rBottomY.i - minFormHeight, -1);
                     return;
 
                 case CursorResizeType.BottomLeft:
                     this.changingX = this.rLeftX;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.BottomLine:
                     this.changingX = null;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(-1, -1, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(-1, -1, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.BottomRight:
                     this.changingX = this.rRightX;
                     this.changingY = this.rBottomY;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, -1, this.rTopY.i + 150);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, -1, this.rTopY.i + minFormHeight);
                     return;
 
                 case CursorResizeType.LeftLine:
                     this.changingX = this.rLeftX;
                     this.changingY = null;
-                    this.SetResizeLimits(this.rRightX.i - 0x1a7, -1, -1, -1);
+                    this.SetResizeLimits(this.rRightX.i - minFormWidth, -1, -1, -1);
                     return;
 
                 case CursorResizeType.RightLine:
                     this.changingX = this.rRightX;
                     this.changingY = null;
-                    this.SetResizeLimits(-1, this.rLeftX.i + 0x1a7, -1, -1);
+                    this.SetResizeLimits(-1, this.rLeftX.i + minFormWidth, -1, -1);
                     return;
 
                 case CursorResizeType.None:
@@ -250,27 +250,27 @@ namespace ExControls
         /// </summary>
         protected void PropogateEvents(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
-                if (((!(control2 is DataGridView) && !(control2 is ComboBox)) && !(control2 is TextBox)) && !(control2 is Button))
+                if (((!(child is DataGridView) && !(child is ComboBox)) && !(child is TextBox)) && !(child is Button))
                 {
-                    control2.MouseDown += new MouseEventHandler(this.RoundRectForm_MouseDown);
-                    control2.MouseUp += new MouseEventHandler(this.RoundRectForm_MouseUp);
-                    control2.MouseMove += new MouseEventHandler(this.RoundRectForm_MouseMove);
+                    child.MouseDown += new MouseEventHandler(this.RoundRectForm_MouseDown);
+                    child.MouseUp += new MouseEventHandler(this.RoundRectForm_MouseUp);
+                    child.MouseMove += new MouseEventHandler(this.RoundRectForm_MouseMove);
                 }
-                this.PropogateEvents(control2);
+                this.PropogateEvents(child);
             }
         }
 
         protected void ResumeLayoutSubControls(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
                 // Exact type match, so classes derived from Panel are skipped. Only direct
                 // children are affected.
-                if (control2.GetType() == typeof(Panel))
+                if (child.GetType() == typeof(Panel))
                 {
-                    control2.ResumeLayout(false);
+                    child.ResumeLayout(false);
                 }
             }
             this.ResumeLayout(true);
@@ -284,18 +284,18 @@ namespace ExControls
         /// </summary>
         private CursorResizeType RoundCornerForm_DetectCursor()
         {
-            int num = Math.Abs((int) (Control.MousePosition.X - base.Location.X));
-            int num2 = Math.Abs((int) (Control.MousePosition.X - (base.Location.X + base.Width)));
-            int num3 = Math.Abs((int) (Control.MousePosition.Y - base.Location.Y));
-            int num4 = Math.Abs((int) (Control.MousePosition.Y - (base.Location.Y + base.Height)));
-            if (num < this.m_deltaX)
+            int distLeft = Math.Abs(Control.MousePosition.X - base.Location.X);
+            int distRight = Math.Abs(Control.MousePosition.X - (base.Location.X + base.Width));
+            int distTop = Math.Abs(Control.MousePosition.Y - base.Location.Y);
+            int distBottom = Math.Abs(Control.MousePosition.Y - (base.Location.Y + base.Height));
+            if (distLeft < this.m_deltaX)
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNWSE;
                     return CursorResizeType.TopLeft;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNESW;
                     return CursorResizeType.BottomLeft;
@@ -303,14 +303,14 @@ namespace ExControls
                 base.Cursor = Cursors.SizeWE;
                 return CursorResizeType.LeftLine;
             }
-            else if (num2 < this.m_deltaX)
+            else if (distRight < this.m_deltaX)
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNESW;
                     return CursorResizeType.TopRight;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNWSE;
                     return CursorResizeType.BottomRight;
@@ -320,12 +320,12 @@ namespace ExControls
             }
             else
             {
-                if (num3 < this.m_deltaY)
+                if (distTop < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNS;
                     return CursorResizeType.TopLine;
                 }
-                if (num4 < this.m_deltaY)
+                if (distBottom < this.m_deltaY)
                 {
                     base.Cursor = Cursors.SizeNS;
                     return CursorResizeType.BottomLine;
@@ -464,11 +464,11 @@ namespace ExControls
 
         protected void SuspendLayoutSubControls(Control control)
         {
-            foreach (Control control2 in control.Controls)
+            foreach (Control child in control.Controls)
             {
-                if (control2.GetType() == typeof(Panel))
+                if (child.GetType() == typeof(Panel))
                 {
-                    control2.SuspendLayout();
+                    child.SuspendLayout();
                 }
             }
             this.SuspendLayout();
@@ -520,7 +520,7 @@ namespace ExControls
             {
                 CreateParams createParams = base.CreateParams;
                 // 0x20000 is CS_DROPSHADOW; it gives the borderless window a shadow.
-                createParams.ClassStyle |= 0x20000;
+                createParams.ClassStyle |= CS_DROPSHADOW;
                 return createParams;
             }
         }
