@@ -519,7 +519,7 @@ namespace ExControls
             get
             {
                 CreateParams createParams = base.CreateParams;
-                // 0x20000 is CS_DROPSHADOW; it gives the borderless window a shadow.
+                // CS_DROPSHADOW gives the borderless window a shadow.
                 createParams.ClassStyle |= CS_DROPSHADOW;
                 return createParams;
             }
