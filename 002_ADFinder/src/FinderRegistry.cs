@@ -685,8 +685,8 @@ namespace ADFinder
             hTable.Add("SI_SEARCH_NOTES",0);
             hTable.Add("SI_SEARCH_METHOD_NAME",SiSearchMethod_LookFor_StartsWith);
             hTable.Add("SI_SEARCH_METHOD_SURNAME",SiSearchMethod_LookFor_StartsWith);
-            // For the search methods, names and e-mail default to 1 and the other fields default
-            // to 2. What each number means is decided by the search code that reads them.
+            // For the search methods, names and e-mail default to StartsWith and the other fields
+            // to Contains.
             hTable.Add("SI_SEARCH_METHOD_PHONE",SiSearchMethod_LookFor_Contains);
             hTable.Add("SI_SEARCH_METHOD_FAX",SiSearchMethod_LookFor_Contains);
             hTable.Add("SI_SEARCH_METHOD_MOBILE",SiSearchMethod_LookFor_Contains);
