@@ -204,7 +204,7 @@ namespace ADFinder
 
         public void DumpResitryToLog(string HeaderNote)
         {
-            DumpResitryToLog(@"Software\CorporateDirectory", HeaderNote, 1);
+            DumpResitryToLog(APP_REG_ROOT, HeaderNote, 1);
         }
 
         /// <summary>

@@ -698,7 +698,7 @@ namespace ADFinder
             hTable.Add("SI_SEARCH_RESULT_INCLUDE_PHONE",0);
             // Stored as a string, unlike the other defaults, but Convert.ToInt32 in FormWidth
             // still reads it as 450.
-            hTable.Add("UI_WIDTH_FORM",Convert.ToString(450));
+            hTable.Add("UI_WIDTH_FORM",Convert.ToString((int)Common.FormSize.Normal));
             hTable.Add("UI_WIDTH_FIRSTNAME",75);
             hTable.Add("UI_WIDTH_LASTNAME",75);
             hTable.Add("UI_WIDTH_EMAIL",160);

@@ -34,7 +34,7 @@ namespace ADFinder.DBS
         public LocalDbSync()
         {
             // Registry value 0 selects local names; any other value selects directory names.
-            if (AppReg.Instance.RegExpVarsSource == 0) m_regExpVarsSource = RegExpVarsSource.UseLocalDbsColList;
+            if (AppReg.Instance.RegExpVarsSource == (int)RegExpVarsSource.UseLocalDbsColList) m_regExpVarsSource = RegExpVarsSource.UseLocalDbsColList;
             else m_regExpVarsSource = RegExpVarsSource.UseRemoteAdColList;
             UpdateRemoteLocalColNamesList();
         }
@@ -94,9 +94,8 @@ namespace ADFinder.DBS
 
             try
             {
-                int rowsNum = dataTable.Rows.Count;
                 // An empty table returns false even though nothing failed.
-                if (rowsNum == 0) return false;
+                if (dataTable.Rows.Count == 0) return false;
 
                 RemoteDbConfig.TblColumnsConfig remoteTblColInfo = RemoteDbConfig.Inst.tblColumnsConfig;
                 RemoteDbConfig.TblColumnsConfig.TblColInfoItem[] remoteTblColInfoList = remoteTblColInfo.GetList();
