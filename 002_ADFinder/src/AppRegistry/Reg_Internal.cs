@@ -140,7 +140,7 @@ namespace ADFinder.AppRegistry
             }
             set
             {
-                base.SetKeyValue("SYS_ADMIN", Convert.ToInt32(value));
+                base.SetKeyValue("SYS_ADMIN", value);
             }
         }
 
@@ -152,7 +152,7 @@ namespace ADFinder.AppRegistry
             }
             set
             {
-                base.SetKeyValue("AD_GET_ALL_USER_PERSONAL_INFO", Convert.ToInt32(value));
+                base.SetKeyValue("AD_GET_ALL_USER_PERSONAL_INFO", value);
             }
         }
 
@@ -164,7 +164,7 @@ namespace ADFinder.AppRegistry
             }
             set
             {
-                base.SetKeyValue("SYS_PERSONAL_INFO_MENU", Convert.ToInt32(value));
+                base.SetKeyValue("SYS_PERSONAL_INFO_MENU", value);
             }
         }
 

@@ -32,7 +32,7 @@ namespace ADFinder.AppRegistry
         public int          IsExcelUseOledbFlag
         {
             get{ return Convert.ToInt32(hTableInt["EXCEL_USE_OLEDB"]); }
-            set{ SetKeyValue("EXCEL_USE_OLEDB",Convert.ToInt32(value)); }
+            set{ SetKeyValue("EXCEL_USE_OLEDB",value); }
         }
 
         public Reg_RemoteSources(bool bCurrentUser
@@ -80,8 +80,7 @@ namespace ADFinder.AppRegistry
                             hTableStr[t_key] = m_regKey.GetValue(t_key);
                         else
                         {
-                            string sz = m_regKey.GetValue(t_key).ToString();
-                            hTableStr.Add(t_key, sz);
+                            hTableStr.Add(t_key, m_regKey.GetValue(t_key).ToString());
                         }
                     }
                     catch(Exception ex)

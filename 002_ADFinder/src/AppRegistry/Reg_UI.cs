@@ -109,7 +109,7 @@ namespace ADFinder.AppRegistry
         {
             // Reads the cached table rather than the registry. A missing entry converts to 0.
             get { return System.Convert.ToInt32(hTableInt["UI_THEME_PROFILE_NUM"]); }
-            set { SetKeyValue("UI_THEME_PROFILE_NUM", System.Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_PROFILE_NUM", value); }
         }
         #endregion
     }

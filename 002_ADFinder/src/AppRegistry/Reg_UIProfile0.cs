@@ -82,7 +82,7 @@ namespace ADFinder.AppRegistry
             // rather than throwing.
             get { return Convert.ToInt32(hTableInt[("UI_THEME_00_SIDE_BORDER_ENB")]); }
             // Writes go through SetKeyValue under the same key name that SetDefaultValues uses.
-            set { SetKeyValue("UI_THEME_00_SIDE_BORDER_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_00_SIDE_BORDER_ENB", value); }
         }
 
         public Color UI_THEME_TITLE_COLOR
@@ -102,14 +102,14 @@ namespace ADFinder.AppRegistry
                 FontStyleNum numFontStyle = (FontStyleNum)(Convert.ToInt32(hTableInt[("UI_THEME_00_TITLE_FONT_STYLE")]));
                 return numToFontStyle(numFontStyle);
             }
-            set { SetKeyValue("UI_THEME_00_TITLE_FONT_STYLE", Convert.ToInt32((Int32)(FontStyleToNum(value)))); }
+            set { SetKeyValue("UI_THEME_00_TITLE_FONT_STYLE", (int)FontStyleToNum(value)); }
         }
 
         // ----------
         public int UI_THEME_TOP_GLASS_STYLE_ENB
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_10_TOP_GLASS_STYLE_ENB")]); }
-            set { SetKeyValue("UI_THEME_10_TOP_GLASS_STYLE_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_10_TOP_GLASS_STYLE_ENB", value); }
         }
         public Color UI_THEME_TOP_START_COLOR
         {
@@ -124,7 +124,7 @@ namespace ADFinder.AppRegistry
         public int UI_THEME_TOP_SWITCH_POINT_PERCENT
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_10_TOP_SWITCH_POINT_PERCENT")]); }
-            set { SetKeyValue("UI_THEME_10_TOP_SWITCH_POINT_PERCENT", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_10_TOP_SWITCH_POINT_PERCENT", value); }
         }
         // -----------------------
         public Color UI_THEME_MIDDLE_START_COLOR
@@ -140,13 +140,13 @@ namespace ADFinder.AppRegistry
         public int UI_THEME_MIDDLE_SWITCH_POINT_PERCENT
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_20_MID_SWITCH_POINT_PERCENT")]); }
-            set { SetKeyValue("UI_THEME_20_MID_SWITCH_POINT_PERCENT", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_20_MID_SWITCH_POINT_PERCENT", value); }
         }
         // --------------------
         public int UI_THEME_BOTTOM_GLASS_STYLE_ENB
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_30_BOT_GLASS_STYLE_ENB")]); }
-            set { SetKeyValue("UI_THEME_30_BOT_GLASS_STYLE_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_30_BOT_GLASS_STYLE_ENB", value); }
         }
         public Color UI_THEME_BOTTOM_START_COLOR
         {
@@ -161,14 +161,14 @@ namespace ADFinder.AppRegistry
         public int UI_THEME_BOTTOM_SWITCH_POINT_PERCENT
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_30_BOT_SWITCH_POINT_PERCENT")]); }
-            set { SetKeyValue("UI_THEME_30_BOT_SWITCH_POINT_PERCENT", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_30_BOT_SWITCH_POINT_PERCENT", value); }
         }
 
         // ----------------
         public int UI_THEME_GLASS_GLOW_ENB
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_40_GLASS_GLOW_ENB")]); }
-            set { SetKeyValue("UI_THEME_40_GLASS_GLOW_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_40_GLASS_GLOW_ENB", value); }
         }
 
         public Color UI_THEME_GLASS_GLOW_COLOR
@@ -199,13 +199,13 @@ namespace ADFinder.AppRegistry
             }
             // FontStyleToNum maps the FontStyle back to the stored integer form, matching the
             // getter above.
-            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_FONT_STYLE", Convert.ToInt32((Int32)(FontStyleToNum(value)))); }
+            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_FONT_STYLE", (int)FontStyleToNum(value)); }
         }
 
         public int UI_THEME_HIDE_BUTTON_CORNER_RADIUS
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_50_HIDE_BUTTON_CORNER_RADIUS")]); }
-            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_CORNER_RADIUS", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_CORNER_RADIUS", value); }
         }
 
         public Color UI_THEME_HIDE_BUTTON_GLOW_COLOR
@@ -217,7 +217,7 @@ namespace ADFinder.AppRegistry
         public int UI_THEME_HIDE_BUTTON_INNER_BORDER_ENB
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_50_HIDE_BUTTON_INNER_BORDER_ENB")]); }
-            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_INNER_BORDER_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_INNER_BORDER_ENB", value); }
         }
 
         public Color UI_THEME_HIDE_BUTTON_INNER_BORDER_COLOR
@@ -229,7 +229,7 @@ namespace ADFinder.AppRegistry
         public int UI_THEME_HIDE_BUTTON_OUTER_BORDER_ENB
         {
             get { return Convert.ToInt32(hTableInt[("UI_THEME_50_HIDE_BUTTON_OUTER_BORDER_ENB")]); }
-            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_OUTER_BORDER_ENB", Convert.ToInt32(value)); }
+            set { SetKeyValue("UI_THEME_50_HIDE_BUTTON_OUTER_BORDER_ENB", value); }
         }
 
         public Color UI_THEME_HIDE_BUTTON_OUTER_BORDER_COLOR
