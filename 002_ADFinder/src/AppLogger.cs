@@ -136,7 +136,7 @@ namespace ADFinder
         static void SetCurrentLogFile(int poolIdx)
         {
             // The previous index is kept so it can be restored if the switch fails.
-            int temp_poolindex = m_PoolIdx;
+            int previousPoolIdx = m_PoolIdx;
             try
             {
                 m_PoolIdx = poolIdx;
@@ -155,7 +155,7 @@ namespace ADFinder
             {
                 // On failure the index goes back to the old value, but the current entry is still
                 // the one requested.
-                m_PoolIdx = temp_poolindex;
+                m_PoolIdx = previousPoolIdx;
                 m_CurrentLogFile = LoggerFilePool[poolIdx];
 
             }
@@ -565,7 +565,7 @@ namespace ADFinder
             /// The size argument is ignored here. m_logFileSize is filled from the file length in
             /// CreateLoggerFiles.
             /// </summary>
-            public PoolElement(string filePathName, StreamWriter logWriter, long m_logFileSize)
+            public PoolElement(string filePathName, StreamWriter logWriter, long logFileSize)
             {
                 logFileNamePath         = filePathName;
                 m_logWriter = logWriter;
