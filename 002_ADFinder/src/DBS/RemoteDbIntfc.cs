@@ -76,11 +76,11 @@ namespace ADFinder.DBS
         {
             int nPhotoField = -1;
             int nSiteField = -1;
-            int nTelephoneNumber = -1;
-            int nMobileNumber = -1;
+            int nTelephoneNumberIdx = -1;
+            int nMobileNumberIdx = -1;
 
             int nNumOfPhoneNumbers = 0;
-            bool bIsUserProfileAttemptToChange = false;
+            bool bPhoneBookSettingsFound = false;
             // Any non-empty sn or givenName counts as having a name.
             bool bHasNames = false; //avoid users WITHOUT names records
             bool bAccept = true;
@@ -109,7 +109,7 @@ namespace ADFinder.DBS
                             bHasNames |= (szNewValue.Equals("") == false);
                             // A givenName of exactly "PhoneBook-Settings" marks a settings record;
                             // its photo and site values are written to the registry further down.
-                            bIsUserProfileAttemptToChange = (szNewValue.CompareTo("PhoneBook-Settings") == 0);
+                            bPhoneBookSettingsFound = (szNewValue.CompareTo("PhoneBook-Settings") == 0);
                             break;
                         case "info":                //userAttribute.adDbsColName: "info": Employee Photo Url
                             nPhotoField = i;
@@ -171,10 +171,10 @@ namespace ADFinder.DBS
                             }
                             break;
                         case "telephoneNumber": //userAttribute.adDbsColName: "telephoneNumber"           
-                            nTelephoneNumber = i;
+                            nTelephoneNumberIdx = i;
                             break;
                         case "mobile":         //userAttribute.adDbsColName: "mobile"               
-                            nMobileNumber = i;
+                            nMobileNumberIdx = i;
                             break;
                         default:
                             break;
@@ -189,14 +189,14 @@ namespace ADFinder.DBS
             }
 
             // By this way, when photo is updated, Custom Image server will download it on the next Sync Process
-            if (bIsUserProfileAttemptToChange && (nPhotoField != -1))
+            if (bPhoneBookSettingsFound && (nPhotoField != -1))
             {
                 String szCurrentPhotoUrl = rowRecord[nPhotoField].ToString();
                 EmployeeInfo.EmpPhotoUrl_SaveInRegistry(szCurrentPhotoUrl);
             }
 
             // By this way, when site is updated, Site content will be reloaded automatically
-            if (bIsUserProfileAttemptToChange && (nSiteField != -1))
+            if (bPhoneBookSettingsFound && (nSiteField != -1))
             {
                 String szActiveSite = rowRecord[nSiteField].ToString();
                 EmployeeInfo.EmpSiteUrl_SaveInRegistry(szActiveSite);
@@ -207,9 +207,9 @@ namespace ADFinder.DBS
             {
                 // Phone checks run after the loop, so they see the final values in the row. The
                 // phone rule can only reject a row, never bring a disabled one back.
-                if ((nTelephoneNumber != -1) && rowRecord[nTelephoneNumber].ToString().Length > 0)
+                if ((nTelephoneNumberIdx != -1) && rowRecord[nTelephoneNumberIdx].ToString().Length > 0)
                     nNumOfPhoneNumbers++;
-                if ((nMobileNumber != -1) && rowRecord[nMobileNumber].ToString().Length > 0)
+                if ((nMobileNumberIdx != -1) && rowRecord[nMobileNumberIdx].ToString().Length > 0)
                     nNumOfPhoneNumbers++;
                 if (bAccept)
                     bAccept = (nNumOfPhoneNumbers > 0);

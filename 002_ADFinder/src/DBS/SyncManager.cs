@@ -468,8 +468,7 @@ namespace ADFinder.DBS
 
             // Restores the persisted foreground index before checking readiness, so the check
             // tests the database used last time.
-            int nActiveDbsIndex = _AppReg.LocalDbsForegroundIndex;
-            LocalDbHandling.SetForegroundDbs(nActiveDbsIndex);
+            LocalDbHandling.SetForegroundDbs(_AppReg.LocalDbsForegroundIndex);
 
             // Should we swap? Try Db0, and if false, try Db1
 
@@ -638,7 +637,7 @@ namespace ADFinder.DBS
 
             int localDbPoolDbRowsCount = 0;       // last cccount
             int totalRowsCount = 0;               // total sync
-            int totalRowsTemporary = 0;           // last sync
+            int rowsAtLastCommit = 0;           // last sync
             int totalTicksTickStart = 0;
 
             // Masking clears the sign bit, so the start tick is never negative.
@@ -760,7 +759,7 @@ namespace ADFinder.DBS
                                 // Commits and reopens the transaction after each 1000 or more new
                                 // rows, which keeps each transaction bounded. With 128-row batches
                                 // the first commit happens at 1024 rows and the next at 2048.
-                                if (totalRowsCount >= (totalRowsTemporary + 1000))  // :-) every 1000 add
+                                if (totalRowsCount >= (rowsAtLastCommit + 1000))  // :-) every 1000 add
                                 {
                                     // The rate is computed and logged only at trace level 3 or
                                     // higher.
@@ -782,7 +781,7 @@ namespace ADFinder.DBS
                                     AppLogger.LogMsgInfo3("SyncDbs seq #2.14");
                                     localDBSync.TransBegin();
                                     AppLogger.LogMsgInfo3("SyncDbs seq #2.15");
-                                    totalRowsTemporary = totalRowsCount;
+                                    rowsAtLastCommit = totalRowsCount;
                                 }
 
                             }
