@@ -357,25 +357,25 @@ namespace ADFinder
 		/// contains gives %word%, exact gives the word alone; unknown values fall back to
 		/// starts-with.
 		/// </summary>
-		private void SetSearchMethodString(ref string s1, ref string s2, int RegFieldSerachMethod)
+		private void SetSearchMethodString(ref string szLikePrefix, ref string szLikeSuffix, int RegFieldSerachMethod)
 		{
 			switch(RegFieldSerachMethod)
 			{
 				case FinderRegistry.SiSearchMethod_LookFor_StartsWith:
-					s1 = "";
-					s2 = "%";
+					szLikePrefix = "";
+					szLikeSuffix = "%";
 					break;
 				case FinderRegistry.SiSearchMethod_LookFor_Contains:
-					s1 = "%";
-					s2 = "%";
+					szLikePrefix = "%";
+					szLikeSuffix = "%";
 					break;
 				case FinderRegistry.SiSearchMethod_LookFor_Exact:
-					s1 = "";
-					s2 = "";
+					szLikePrefix = "";
+					szLikeSuffix = "";
 					break;
 				default:
-					s1 = "";
-					s2 = "%";
+					szLikePrefix = "";
+					szLikeSuffix = "%";
 					break;
 			}
 		}
@@ -487,11 +487,9 @@ namespace ADFinder
 
 		private string[] SplitCriteria(string criteria)
 		{
-			string[] crit = null;
 			// Quotes are doubled for use in filter strings; repeated spaces produce empty words,
 			// which then match with only the surrounding wildcards.
-			crit = criteria.Trim().Replace("'", "''").Split(Convert.ToChar(" "));
-			return crit; 
+			return criteria.Trim().Replace("'", "''").Split(Convert.ToChar(" "));
 		}
 		
 		private void CreateDefaultDB()

@@ -323,10 +323,8 @@ namespace ADFinder
 		/// </summary>
 		private string [] SplitCriteria(string criteria)
 		{
-			string[] splited;
-			splited = new string[] {" "};
 			return (criteria.Trim().Split(
-				splited,
+				new string[] {" "},
 				StringSplitOptions.RemoveEmptyEntries));
 		}
 
@@ -355,8 +353,8 @@ namespace ADFinder
 			private bool m_bSearchCacheActive  = false;
 			private string m_lastSearchStr = string.Empty; 
           
-			private int m_minRecordsToUseCachedResults      = 1000000;
-			private int m_currentMinRecordsToUseCachedResults= 1000000;
+			private int m_maxRecordsToUseCachedResults      = 1000000;
+			private int m_currentMaxRecordsToUseCachedResults= 1000000;
 			private int m_TOP                               = 1000 ;
 
 			private string[] m_SearchStrings = new string [70] ;
@@ -364,11 +362,11 @@ namespace ADFinder
 			//---------------------------------------------
 
 			//---------------------------------------------
-			public CachedSearch(int minRecordsToUseCachedResults) 
+			public CachedSearch(int maxRecordsToUseCachedResults) 
 			{
-				this.m_minRecordsToUseCachedResults   = minRecordsToUseCachedResults;
-				this.m_currentMinRecordsToUseCachedResults  = minRecordsToUseCachedResults;
-				this.m_TOP                            = minRecordsToUseCachedResults+1 ;  
+				this.m_maxRecordsToUseCachedResults   = maxRecordsToUseCachedResults;
+				this.m_currentMaxRecordsToUseCachedResults  = maxRecordsToUseCachedResults;
+				this.m_TOP                            = maxRecordsToUseCachedResults+1 ;  
 			}
 
 			//---------------------------------------------
@@ -396,8 +394,8 @@ namespace ADFinder
 					};
 				m_TOP                                = 
 					topBySearchLen[Math.Min(searchString.Length, topBySearchLen.Length-1)];
-				m_currentMinRecordsToUseCachedResults      = m_TOP - 1;
-				m_minRecordsToUseCachedResults             = m_TOP - 1;
+				m_currentMaxRecordsToUseCachedResults      = m_TOP - 1;
+				m_maxRecordsToUseCachedResults             = m_TOP - 1;
 				return m_TOP;
 			}    
 			//---------------------------------------------
@@ -452,7 +450,7 @@ namespace ADFinder
 				if
 				(
 					foundNumOfUsers       > 0
-					&& foundNumOfUsers    <= m_currentMinRecordsToUseCachedResults
+					&& foundNumOfUsers    <= m_currentMaxRecordsToUseCachedResults
 				)
 				{
 					int currentNumOfChars = -1;
@@ -461,7 +459,7 @@ namespace ADFinder
 					bool bNonOneCharAdded = false ;
 					if(IsCacheOff() == true)	// Original search without help
 					{
-						m_currentMinRecordsToUseCachedResults = foundNumOfUsers ;
+						m_currentMaxRecordsToUseCachedResults = foundNumOfUsers ;
 						m_bSearchCacheActive = true;
 					}
 					else
@@ -512,7 +510,7 @@ namespace ADFinder
 			{
 				m_bSearchCacheActive = false;
 				m_searchStrIdx       = -1;
-				m_currentMinRecordsToUseCachedResults = m_minRecordsToUseCachedResults;
+				m_currentMaxRecordsToUseCachedResults = m_maxRecordsToUseCachedResults;
 				return ;
 			}
 			//---------------------------------------------

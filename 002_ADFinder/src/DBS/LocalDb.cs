@@ -283,9 +283,8 @@ namespace ADFinder.DBS
 		}
 		public OleDbConnection OpenForegroundConnection(ref bool bDbsWereSwapped)
 		{
-			string szDbsFileName = LocalDbHandling.GetForegroundDbsName();
 			return OpenPoolConnection(
-				szDbsFileName,
+				LocalDbHandling.GetForegroundDbsName(),
 				ref bDbsWereSwapped
 				);
 		}
@@ -295,9 +294,8 @@ namespace ADFinder.DBS
 		/// </summary>
 		public OleDbConnection OpenBackgroundConnection(ref bool bDbsWereSwapped)
 		{
-			string szDbsFileName = LocalDbHandling.GetForegroundDbsName();
 			return OpenPoolConnection(
-				szDbsFileName,
+				LocalDbHandling.GetForegroundDbsName(),
 				ref bDbsWereSwapped
 				);
 		}
@@ -472,10 +470,9 @@ namespace ADFinder.DBS
 		{
 			if(CreateMDBInstance(szLocalDbsName) == true)
 			{
-				string szTblName = "TBL_Users";
 				CreateDbsTable(
 					szLocalDbsName, 
-					szTblName
+					"TBL_Users"
 					);
 			}
 			return;
