@@ -244,11 +244,7 @@ namespace ADFinder.AppForm
                 UI_THEME_TITLE_COLOR = Color.White;
                 UI_THEME_TITLE_FONT_STYLE = FontStyle.Regular;
 
-                // As in 206, everything from 204 is kept and only the top and bottom start colours
-                // become blue.
                 Color lightBlue = Color.FromArgb(255, 4, 148, 202);
-                // The chain is 200 then 204 then this one, so this theme keeps 204's glass and
-                // glow settings and only swaps the top and bottom start colour to purple.
                 Color darkBlue = lightBlue;
 
                 UI_THEME_TOP_START_COLOR = lightBlue;
@@ -382,6 +378,8 @@ namespace ADFinder.AppForm
         {
             public AppUI_Profile205()
             {
+                // As in 206, everything from 204 is kept and only the top and bottom start colours
+                // become blue.
                 Color color;
 
                 color = Color.Blue;
@@ -394,6 +392,8 @@ namespace ADFinder.AppForm
         {
             public AppUI_Profile206()
             {
+                // The chain is 200 then 204 then this one, so this theme keeps 204's glass and
+                // glow settings and only swaps the top and bottom start colour to purple.
                 Color color;
 
                 color = Color.Purple;
@@ -594,7 +594,7 @@ namespace ADFinder.AppForm
                 UI_THEME_TITLE_COLOR = Color.FromArgb(255, 255, 255); //white
 
                 UI_THEME_TOP_GLASS_STYLE_ENB = false;
-                // The three-argument form is opaque, the same as 497.
+                // The three-argument form is opaque, the same as in profile 700.
                 UI_THEME_TOP_START_COLOR = Color.FromArgb(111, 171, 253);
                 UI_THEME_TOP_END_COLOR = brightBlue;
                 UI_THEME_TOP_SWITCH_POINT_PERCENT = 100;
