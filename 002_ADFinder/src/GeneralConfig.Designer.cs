@@ -86,7 +86,7 @@ namespace ADFinder
             this.Controls.Add(this.panelDgv1);
             this.Name = "GeneralConfig";
             this.Text = "QueryConfig";
-            this.Load += new System.EventHandler(this.QueryConfig_Load);
+            this.Load += new System.EventHandler(this.GeneralConfig_Load);
             this.panelDgv1.ResumeLayout(false);
             ((System.ComponentModel.ISupportInitialize)(this.dgv1General)).EndInit();
             this.ResumeLayout(false);

@@ -58,7 +58,7 @@ namespace ADFinder
             return true;
         }
 
-        private void QueryConfig_Load(object sender, System.EventArgs e)
+        private void GeneralConfig_Load(object sender, System.EventArgs e)
         {
             string[] colList =
             {

@@ -562,11 +562,11 @@ namespace ADFinder
 			return ADFinder.DBS.LocalDbConfig.Inst.tblColumnsConfig.ColItem(dbsColName);
 		}
 
-		private void SetGui(CheckBox cbShow, CheckBox cbSearch, string szCbName)
+		private void SetGui(CheckBox cbShow, CheckBox cbSearch, string dbsColName)
 		{
 			// Only rows allowed in settings take a slot and advance rowGuiY, so the hidden rows
 			// leave no empty space in the list.
-			if (this.ColInfo(szCbName).bShowInSetting)
+			if (this.ColInfo(dbsColName).bShowInSetting)
 			{
 				cbShow.Location   = new Point(this.showColX, this.rowGuiY);
 				cbSearch.Location = new Point(this.searchColX, this.rowGuiY);
@@ -582,8 +582,8 @@ namespace ADFinder
 
 			// The checked states are loaded for hidden rows too, so OK writes their stored flags
 			// back instead of false.
-			cbShow.Checked = this.ColInfo(szCbName).bShow;
-			cbSearch.Checked = this.ColInfo(szCbName).bSearchable; // yes it's not 'else-if'
+			cbShow.Checked = this.ColInfo(dbsColName).bShow;
+			cbSearch.Checked = this.ColInfo(dbsColName).bSearchable; // yes it's not 'else-if'
 		}
 
 		private void frmSettings_Load(object sender, System.EventArgs e)

@@ -544,7 +544,7 @@ namespace ExControls
         /// </summary>
         private class RefInt32
         {
-            public int i = 0x7fffffff;
+            public int i = dontChangeVal;
         }
     }
 }

@@ -84,7 +84,7 @@ namespace ADFinder.Utils
         /// <summary>
         /// Unlike SetWindowsPreferedLocation, these positions have no margin.
         /// </summary>
-        public static System.Drawing.Point GetWindowsPreferedLocation(FormLocationType formLocation, int parentHeight, int parentWidth)
+        public static System.Drawing.Point GetWindowsPreferedLocation(FormLocationType formLocation, int formHeight, int formWidth)
         {
             System.Drawing.Rectangle skWorkingArea = SystemInformation.WorkingArea;
 
@@ -97,16 +97,16 @@ namespace ADFinder.Utils
                     y_pos = skWorkingArea.Top;
                     break;
                 case FormLocationType.LocTopRight:
-                    x_pos = skWorkingArea.Right - parentWidth;
+                    x_pos = skWorkingArea.Right - formWidth;
                     y_pos = skWorkingArea.Top;
                     break;
                 case FormLocationType.LocBottomLeft:
                     x_pos = skWorkingArea.Left;
-                    y_pos = skWorkingArea.Bottom - parentHeight;
+                    y_pos = skWorkingArea.Bottom - formHeight;
                     break;
                 case FormLocationType.LocBottomRight:
-                    x_pos = skWorkingArea.Right - parentWidth;
-                    y_pos = skWorkingArea.Bottom - parentHeight;
+                    x_pos = skWorkingArea.Right - formWidth;
+                    y_pos = skWorkingArea.Bottom - formHeight;
                     break;
             }
             return (new System.Drawing.Point(x_pos, y_pos));
